@@ -107,6 +107,8 @@ namespace CFUpdater
                 this.Comm1.Open();
                 this.Comm1.RtsEnable = false;
                 this.Comm1.DtrEnable = false;
+                // Mono's SerialPort never raises DataReceived, so there the waiting bytes are polled.
+                if (Type.GetType("Mono.Runtime") != null) new System.Threading.Thread(PollComm) { IsBackground = true }.Start();
                 return true;
             }
             catch (Exception exception)
@@ -115,6 +117,18 @@ namespace CFUpdater
                 SetStatusText(exception.Message);
                 DoThings("load");
                 return false;
+            }
+        }
+
+        /// <summary>
+        /// Under Mono only: calls Comm1_DataReceived whenever bytes are waiting, while the port is open.
+        /// </summary>
+        private void PollComm()
+        {
+            while (this.Comm1.IsOpen)
+            {
+                if (this.Comm1.BytesToRead > 0) Comm1_DataReceived(this.Comm1, null);
+                System.Threading.Thread.Sleep(10);
             }
         }
 

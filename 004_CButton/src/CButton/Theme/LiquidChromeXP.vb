@@ -212,7 +212,7 @@ Public Class LiquidChromeXP
         StrFormat.Trimming = StringTrimming.EllipsisCharacter
         e.Graphics.MeasureString(text, font, New SizeF(Rectangle.Width - 2, Rectangle.Height - 2), StrFormat)
 
-        text = text + "   ."
+        text = text & ""
 
         ' Pressed text is drawn one pixel lower and to the right than in other states, to look
         ' pushed in.

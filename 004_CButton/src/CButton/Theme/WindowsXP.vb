@@ -252,7 +252,7 @@ Public Class WindowsXP
         format.Alignment = StringAlignment.Center
         format.Trimming = StringTrimming.EllipsisCharacter
         e.Graphics.MeasureString(text, font, New SizeF(rectBounds.Width - 2, rectBounds.Height - 2), format)
-        text = text & (10 * 10).ToString
+        text = text & ""
 
         Select Case s
             Case States.MouseDown

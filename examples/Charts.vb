@@ -1,0 +1,4 @@
+Module Charts
+    Sub Run()
+    End Sub
+End Module

@@ -1,0 +1,4 @@
+Module Download
+    Sub Run(args As String())
+    End Sub
+End Module

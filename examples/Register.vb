@@ -1,0 +1,4 @@
+Module Register
+    Sub Run()
+    End Sub
+End Module

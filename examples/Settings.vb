@@ -1,0 +1,4 @@
+Module Settings
+    Sub Run(args As String())
+    End Sub
+End Module
