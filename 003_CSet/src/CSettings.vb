@@ -539,7 +539,7 @@ Public Class CSettings
         SettingsFile.Dispose()
         Try
             Dim T() As String
-            T = Split(SettBuff, " ")
+            T = SettBuff.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None)
 
             ' Indexes 0-35 are required. Index 11 (line size) is written but not read back here.
             MaxBT = CInt(T(0))
@@ -712,14 +712,14 @@ Public Class CSettings
             ' Rules are cleared before the check, so a file without a rules token leaves the list
             ' empty.
             Rules.Clear()
-            ' Rules are read only when the token begins with a comma.
-            If T.Count > 39 AndAlso T(40).StartsWith(",") Then
+            ' Rules are read from index 40 as RulesToString writes them: seven comma-terminated
+            ' values a rule.
+            If T.Count > 40 Then
                 ff = Split(T(40), ",")
-                ' Skips the first and last pieces of the split, which are the empty pieces on
-                ' either side of the surrounding commas.
-                For Counter = 1 To ff.Count - 2
+                ' The last piece of the split is the empty one after the final comma.
+                For Counter = 0 To ff.Count - 8 Step 7
                     rule = New CFunctions.Rule
-                    RuleData = Split(ff(Counter), ",")
+                    RuleData = ff.Skip(Counter).ToArray()
                     If ff.Count > 0 Then
                         rule.isEnabled = CInt(RuleData(0))
                         rule.FromTemp = CInt(RuleData(1))
