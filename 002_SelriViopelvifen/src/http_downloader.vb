@@ -97,7 +97,12 @@ Public Class http_downloader
             xresp = DirectCast(freq.GetResponse(), FileWebResponse)
             Dim clength As Long = xresp.ContentLength
             xresp.Close()
-            If clength >= (DirectCast(req.GetResponse(), HttpWebResponse)).ContentLength Then
+            ' The server's response is closed at once, so that it holds no connection.
+            Dim slength As Long
+            Using check = req.GetResponse()
+                slength = check.ContentLength
+            End Using
+            If clength >= slength Then
                 RaiseEvent EndFileDownload(Me, Item)
                 strm.Remove(Item)
                 Thread.Sleep(100)
@@ -116,7 +121,7 @@ Public Class http_downloader
             Dim resp As HttpWebResponse
             Dim iStartPos As Integer = 0
             Try
-                ' Writing continues after the bytes already on disk.
+                ' Writing continues after the bytes already on disk, and only the rest is asked for.
                 If System.IO.File.Exists(dLocation + cFile) Then
                     fs.Close()
                     iStartPos = (DirectCast(New FileInfo(dLocation + cFile), FileInfo)).Length
@@ -127,6 +132,9 @@ Public Class http_downloader
                 End If
             Catch
             End Try
+            ' A new request, since the length check above may have sent the first one.
+            req = DirectCast(WebRequest.Create(Item.DownloadURL), HttpWebRequest)
+            If iStartPos > 0 Then req.AddRange(iStartPos)
             resp = DirectCast(req.GetResponse(), HttpWebResponse)
             Dim sChunks As Stream = resp.GetResponseStream()
             streamLength = resp.ContentLength
