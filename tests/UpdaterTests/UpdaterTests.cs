@@ -61,7 +61,7 @@ public class FlashUpdateTests
     [Fact]
     public void TheDeviceReceivesTheFileByteForByteAndOkDatAppears()
     {
-        string root = AppDomain.CurrentDomain.BaseDirectory;
+        string root = typeof(FlashUpdateTests).Assembly.Location;
         while (!File.Exists(Path.Combine(root, "stubs/roaster/start.sh"))) root = Path.GetDirectoryName(root);
         var rnd = new Random(7);
         byte[] expected = Enumerable.Repeat((byte)0xFF, 3 * 128).ToArray();
