@@ -24,7 +24,7 @@ Module Buttons
     End Sub
 
     Sub Run(args As String())
-        Dim path = If(args.Length > 0, args(0), "buttons.png")
+        Dim path = If(args.Length > 0, args(0), "run/buttons.png")
         Dim states = CType([Enum].GetValues(GetType(States)), States())
         Using sheet As New Bitmap(110 + states.Length * 100, 10 + Themes.Length * 40), g = Graphics.FromImage(sheet)
             g.Clear(Color.White)

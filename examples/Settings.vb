@@ -4,7 +4,7 @@
 ''' </summary>
 Module Settings
     Sub Run(args As String())
-        Dim path = If(args.Length > 0, args(0), IO.Path.Combine(IO.Path.GetTempPath(), "roaster-settings.txt"))
+        Dim path = If(args.Length > 0, args(0), "run/settings.txt")
         If File.Exists(path) Then File.Delete(path)
         Dim saved As New CSet.CSettings With {.SettingsFile = path}
         Console.WriteLine("created {0} with defaults: max bean temp {1}", path, saved.MaxBeanTemp)

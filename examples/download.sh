@@ -16,7 +16,7 @@ CONF
 /usr/sbin/nginx -p "$run/nginx" -c "$run/nginx/nginx.conf" &
 nginx=$!
 sleep 1
-mono examples/bin/Debug/net48/Examples.exe download "$run/downloads/" \
+bash examples/run.sh download "$run/downloads/" \
     http://127.0.0.1:8081/roast-log.bin http://127.0.0.1:8081/profile.bin http://127.0.0.1:8081/missing.bin
 kill $nginx
 for f in roast-log.bin profile.bin; do

@@ -5,5 +5,5 @@ cd "$(dirname "$0")/.."
 python3 stubs/registration/service.py 8082 &
 service=$!
 sleep 1
-mono examples/bin/Debug/net48/Examples.exe register
+bash examples/run.sh register
 kill $service
