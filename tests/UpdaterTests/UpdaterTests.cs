@@ -88,4 +88,16 @@ public class FlashUpdateTests
         Assert.Equal(expected, File.ReadAllBytes(Path.Combine(root, "run/roaster/received.bin")));
         Assert.True(File.Exists(Path.Combine(root, "001_CFUpdater/src/bin/Debug/net48/OK.dat")));
     }
+
+    [Fact]
+    public void APortNameWithoutComClosesTheUpdaterWithoutAnException()
+    {
+        string exe = Path.Combine(Path.GetDirectoryName(typeof(frmMain).Assembly.Location), "CFUpdater.exe");
+        var start = new ProcessStartInfo("mono", $"{exe} ttyS0 fw.hex") { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true };
+        using (var run = Process.Start(start))
+        {
+            Assert.True(run.WaitForExit(30000));
+            Assert.DoesNotContain("Exception", run.StandardOutput.ReadToEnd() + run.StandardError.ReadToEnd());
+        }
+    }
 }

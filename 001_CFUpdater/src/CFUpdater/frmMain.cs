@@ -933,7 +933,11 @@ namespace CFUpdater
                 Application.Exit();
                 return;
             }
-            if (!args[1].StartsWith("COM")) Application.Exit();
+            if (!args[1].StartsWith("COM"))
+            {
+                Application.Exit();
+                return;
+            }
 
             StringBuilder sb = new StringBuilder();
             for (int i = 2; i < args.Count<string>(); i++)
