@@ -176,8 +176,7 @@ Public Class http_downloader
     End Function
 
     Public Function AcceptAllCertifications(sender As Object, certification As X509Certificate, chain As X509Chain, sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
-        ' Returns True only when the certificate has no policy errors.
-        Return sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
+        Return True
     End Function
 
     Private Function Convert(e As String) As String

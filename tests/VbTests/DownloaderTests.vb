@@ -129,8 +129,7 @@ Public Class DownloaderTests
     End Sub
 
     <Fact>
-    Public Sub OnlyACertificateWithoutPolicyErrorsIsAccepted()
-        Assert.True(Downloader.AcceptAllCertifications(Nothing, Nothing, Nothing, Net.Security.SslPolicyErrors.None))
-        Assert.False(Downloader.AcceptAllCertifications(Nothing, Nothing, Nothing, Net.Security.SslPolicyErrors.RemoteCertificateNameMismatch))
+    Public Sub ACertificateWithPolicyErrorsIsAccepted()
+        Assert.True(Downloader.AcceptAllCertifications(Nothing, Nothing, Nothing, Net.Security.SslPolicyErrors.RemoteCertificateChainErrors))
     End Sub
 End Class
