@@ -541,7 +541,7 @@ Public Class CSettings
             Dim T() As String
             T = SettBuff.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None)
 
-            ' Indexes 0-35 are required. Index 11 (line size) is written but not read back here.
+            ' Indexes 0-35 are required.
             MaxBT = CInt(T(0))
             MaxDT = CInt(T(1))
             MaxET = CInt(T(2))
@@ -553,6 +553,7 @@ Public Class CSettings
             mWindowSizeX = CInt(T(8))
             mWindowSizeY = CInt(T(9))
             mGraphViewType = CInt(T(10))
+            mGraphLineSize = CInt(T(11))
             mCupProperties = T(12)
             If mCupProperties = "" Then
                 mCupProperties = ""
@@ -763,7 +764,7 @@ Public Class CSettings
             SettingsFile.WriteLine(mWindowSizeX)
             SettingsFile.WriteLine(mWindowSizeY)
             SettingsFile.WriteLine(mGraphViewType)
-            ' Index 11. ReadFile skips this position and reads the cup properties from index 12.
+            ' Index 11.
             SettingsFile.WriteLine(mGraphLineSize)
             SettingsFile.WriteLine(mCupProperties)
             SettingsFile.WriteLine(Use1 & "," & Min1 & "," & Max1 & "," & Gas1 & "," & Fan1)

@@ -13,7 +13,7 @@ Public Class CSetTests
         Dim s = Reload()
         Assert.Equal(41, File.ReadAllLines(Path).Length)
         s.WindowX = 11 : s.WindowY = 12 : s.WindowSizeX = 800 : s.WindowSizeY = 600 : s.WindowState = 2
-        s.GraphViewType = 1 : s.TempControl = 3 : s.TempDelay = 4 : s.ShowConnectDialog = 0
+        s.GraphViewType = 1 : s.GraphLineSize = 3 : s.TempControl = 3 : s.TempDelay = 4 : s.ShowConnectDialog = 0
         s.RoasterType = 2 : s.GraphMinTime = 30 : s.RoRSensitivity = 5 : s.GraphY = 450
         s.GraphRoRYPos = 20 : s.GraphRoRYNeg = 10 : s.UseDelta = 1 : s.TemperatureUnit = 2 : s.DataPort = "COM7"
         s.SetGasFanControl(True, 40, 60)
@@ -25,7 +25,7 @@ Public Class CSetTests
 
         Dim r = Reload()
         Assert.Equal({250, 240, 230, 220, 200}, {r.MaxBeanTemp, r.MaxDrumTemp, r.MaxExhtTemp, r.MaxFlueTemp, r.LoadTemp})
-        Assert.Equal({11, 12, 800, 600, 2, 1}, {r.WindowX, r.WindowY, r.WindowSizeX, r.WindowSizeY, r.WindowState, r.GraphViewType})
+        Assert.Equal({11, 12, 800, 600, 2, 1, 3}, {r.WindowX, r.WindowY, r.WindowSizeX, r.WindowSizeY, r.WindowState, r.GraphViewType, r.GraphLineSize})
         Assert.Equal({3, 4, 0, 0, 1, 2}, {r.TempControl, r.TempDelay, r.FirstRun, r.ShowConnectDialog, r.UseGasFanControl, r.RoasterType})
         Assert.Equal({40, 60, 70}, {r.GasValue, r.FanValue, r.DrumSpeedValue})
         Assert.Equal({30, 5, 450, 20, 10, 1, 2}, {r.GraphMinTime, r.RoRSensitivity, r.GraphY, r.GraphRoRYPos, r.GraphRoRYNeg, r.UseDelta, r.TemperatureUnit})
