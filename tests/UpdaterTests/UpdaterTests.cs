@@ -90,6 +90,24 @@ public class FlashUpdateTests
     }
 
     [Fact]
+    public void AHexFileThatFailsToParseWhenTheDeviceStartsLeavesNoOkDat()
+    {
+        string root = typeof(FlashUpdateTests).Assembly.Location;
+        while (!File.Exists(Path.Combine(root, "stubs/roaster/start.sh"))) root = Path.GetDirectoryName(root);
+        string hex = Path.GetTempFileName();
+        File.WriteAllLines(hex, new[] { ":0400100001020304E2", ":0200300011229C", ":00000001FF" });
+
+        var start = new ProcessStartInfo("bash", $"stubs/roaster/start.sh {hex}") { WorkingDirectory = root, UseShellExecute = false, RedirectStandardOutput = true };
+        using (var run = Process.Start(start))
+        {
+            // The device asked for the transfer and got the end marker in place of a page.
+            Assert.Contains("received 0 pages", run.StandardOutput.ReadToEnd());
+            Assert.True(run.WaitForExit(60000));
+        }
+        Assert.False(File.Exists(Path.Combine(root, "001_CFUpdater/src/bin/Debug/net48/OK.dat")));
+    }
+
+    [Fact]
     public void APortNameWithoutComClosesTheUpdaterWithoutAnException()
     {
         string exe = Path.Combine(Path.GetDirectoryName(typeof(frmMain).Assembly.Location), "CFUpdater.exe");

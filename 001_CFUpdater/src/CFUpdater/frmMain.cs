@@ -197,6 +197,7 @@ namespace CFUpdater
                 chArray = str.ToCharArray();
                 if (chArray[index++] != 0x3a)
                 {
+                    reader.Close();
                     return false;
                 }
                 byteCount = (byte)((this.ASCIItoHEX(chArray[index++]) * 0x10) + this.ASCIItoHEX(chArray[index++]));
@@ -324,6 +325,7 @@ namespace CFUpdater
                 chArray = str.ToCharArray();
                 if (chArray[index++] != 0x3a)
                 {
+                    reader.Close();
                     return false;
                 }
                 byteCount = (byte)((this.ASCIItoHEX(chArray[index++]) * 0x10) + this.ASCIItoHEX(chArray[index++]));
@@ -444,7 +446,7 @@ namespace CFUpdater
                     this.CreateOK();
                     this.DoThings("load");
                 }
-                this.ProgressBar.Value = 0;
+                this.SetProgressBar(1, 0);
                 this.BytePtr = 0;
             }
         }
@@ -655,7 +657,6 @@ namespace CFUpdater
                         CommWriteByte(0xFF);
                         CommWriteByte(0xFF);
                         Comm1.ReadChar();
-                        CreateOK();
                         DoThings("load");
                     }
                 }
@@ -987,7 +988,7 @@ namespace CFUpdater
         /// </summary>
         private void CreateOK()
         {
-            File.Create(AppPath + "OK.dat");
+            File.Create(AppPath + "OK.dat").Dispose();
         }
         #endregion
     }
