@@ -82,6 +82,7 @@ Public Class http_downloader
         End If
         Dim Item = strm(0)
         Dim fs As Stream = Nothing
+        Dim resp As HttpWebResponse = Nothing
         Dim req As HttpWebRequest
         req = DirectCast(WebRequest.Create(Item.DownloadURL), HttpWebRequest)
         Dim cFile = Item.Filename()
@@ -118,7 +119,6 @@ Public Class http_downloader
             fs = New FileStream(dLocation + cFile, FileMode.OpenOrCreate, [FileAccess].Write, FileShare.Write)
             Dim cBuffer = New Byte(sBufferSize - 1) {}
             Dim streamLength As Long
-            Dim resp As HttpWebResponse
             Dim iStartPos As Integer = 0
             Try
                 ' Writing continues after the bytes already on disk, and only the rest is asked for.
@@ -160,7 +160,9 @@ Public Class http_downloader
             If Not bStopped Then
                 RaiseEvent EndFileDownload(Me, Item)
             Else
-                ' A cancelled item stays at the head of the queue and no end event is raised.
+                ' A cancelled item stays at the head of the queue and no end event is raised. The
+                ' flag is cleared, so a later Download resumes the item.
+                bStopped = False
                 Return True
             End If
             strm.Remove(Item)
@@ -169,7 +171,10 @@ Public Class http_downloader
             Download()
         Catch ex As Exception
             ' The failed item stays in the queue, and the items after it are not attempted in this
-            ' call.
+            ' call. The file and the response are closed, so neither stays locked or held.
+            If fs IsNot Nothing Then fs.Close()
+            If resp IsNot Nothing Then resp.Close()
+            If TypeOf ex Is WebException AndAlso DirectCast(ex, WebException).Response IsNot Nothing Then DirectCast(ex, WebException).Response.Close()
             RaiseEvent DownloadFailed(Me, Item, ex)
         End Try
         Return True

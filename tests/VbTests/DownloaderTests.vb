@@ -87,9 +87,11 @@ Public Class DownloaderTests
     <Fact>
     Public Sub AWholeFileIsSkipped()
         File.WriteAllBytes(Folder & "whole.bin", Server.Serve("whole.bin", 3000))
-        Queue("whole.bin")
+        ' Three in a row: a length check that kept its response open would leave the third waiting
+        ' for a free connection.
+        Queue("whole.bin") : Queue("whole.bin") : Queue("whole.bin")
         Downloader.Download()
-        Assert.Equal({"end whole.bin", "complete True"}, Events)
+        Assert.Equal({"end whole.bin", "end whole.bin", "end whole.bin", "complete True"}, Events)
     End Sub
 
     <Fact>
@@ -117,15 +119,21 @@ Public Class DownloaderTests
     End Sub
 
     <Fact>
-    Public Sub CancelStopsAfterTheCurrentChunk()
-        Server.Serve("big.bin", 50000)
+    Public Sub CancelStopsAfterTheCurrentChunkAndDownloadResumes()
+        Dim data = Server.Serve("big.bin", 50000)
         Queue("big.bin")
-        AddHandler Downloader.BytesReceived, Sub(s, item, bytes, total) Downloader.Cancel()
+        Dim cancel As http_downloader.BytesReceivedEventHandler = Sub(s, item, bytes, total) Downloader.Cancel()
+        AddHandler Downloader.BytesReceived, cancel
         Downloader.Download()
         Dim length = New FileInfo(Folder & "big.bin").Length
         Assert.Equal({"started big.bin", $"big.bin {length}/50000", "cancelled"}, Events)
         Assert.InRange(length, 1, 10485)
         Assert.Equal(1, Downloader.DownloadURLitems.Count)
+
+        RemoveHandler Downloader.BytesReceived, cancel
+        Downloader.Download()
+        Assert.Equal(data, File.ReadAllBytes(Folder & "big.bin"))
+        Assert.Equal("complete True", Events.Last())
     End Sub
 
     <Fact>
