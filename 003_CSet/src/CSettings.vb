@@ -539,7 +539,8 @@ Public Class CSettings
         SettingsFile.Dispose()
         Try
             Dim T() As String
-            T = SettBuff.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None)
+            ' The line break after the last value ends the file and adds no token.
+            T = SettBuff.TrimEnd(vbCrLf.ToCharArray()).Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None)
 
             ' Indexes 0-35 are required.
             MaxBT = CInt(T(0))
@@ -686,25 +687,25 @@ Public Class CSettings
 
             ' Tokens past the fixed block are optional and fall back to 0 or an empty port. Append
             ' new fields at the end so older files still load.
-            If T.Count > 35 Then
+            If T.Count > 36 Then
                 mUseDelta = CInt(T(36))
             Else
                 mUseDelta = 0
             End If
 
-            If T.Count > 36 Then
+            If T.Count > 37 Then
                 TempUnit = CInt(T(37))
             Else
                 TempUnit = 0
             End If
 
-            If T.Count > 37 Then
+            If T.Count > 38 Then
                 mDataPort = T(38)
             Else
                 mDataPort = ""
             End If
 
-            If T.Count > 38 Then
+            If T.Count > 39 Then
                 DrumSpeedValue = CInt(T(39))
             Else
                 DrumSpeedValue = 0
@@ -800,11 +801,12 @@ Public Class CSettings
             SettingsFile.WriteLine(DrumSpeedValue)
             ' Index 40. An empty list writes an empty line.
             SettingsFile.WriteLine(RulesToString(Rules))
-            ' Disposing flushes the writer. The Catch hides write errors, which can leave the file
-            ' partly written.
+            ' Disposing flushes the writer. A write error still reaches the caller after the file
+            ' is closed.
             SettingsFile.Dispose()
         Catch ex As Exception
             SettingsFile.Dispose()
+            Throw
         End Try
 
     End Sub
