@@ -19,7 +19,7 @@ Public Class CFunctions
         'least squares regression
 
         Public Class sPoint
-            Public X As Integer
+            Public X As Double
             Public Y As Double
 
         End Class
@@ -131,6 +131,8 @@ Public Class CFunctions
                 tmpstr = "0"
             Else
                 tmpstr = strval.TrimStart("0")
+                ' "0" and "0000" trim to nothing and stand for 0.
+                If tmpstr = "" And strval <> "" Then tmpstr = "0"
             End If
 
             Return CDbl(tmpstr)
@@ -164,7 +166,7 @@ Public Class CFunctions
             Case 3 : Return "L"
             Case 18 : Return "Q No Drum"
             Case 13 : Return "G"
-            Case 20 : Return "Q"
+            Case 20 : Return "Q2"
             Case 14 : Return "P"
             Case 7 : Return "SssH1"
             Case 15 : Return "Q"
@@ -198,7 +200,7 @@ Public Class CFunctions
             Case "L" : Return 3
             Case "Q" : Return 15
             Case "G" : Return 13
-            Case "Q" : Return 20
+            Case "Q2" : Return 20
             Case "P" : Return 14
             Case "SssH1" : Return 7
             Case "Double Q" : Return 16
@@ -360,13 +362,15 @@ Public Class CFunctions
                                     lstPoints = New List(Of CFunctions.Smoothing.sPoint)
                                     For q = 0 To Sensitivity - 1
                                         PointY = New CFunctions.Smoothing.sPoint
-                                        PointY.X = CInt(Graph.Series(i).Points(j + q).XValue)
+                                        PointY.X = Graph.Series(i).Points(j + q).XValue
                                         PointY.Y = Graph.Series(i).Points(j + q).YValues(0)
                                         lstPoints.Add(PointY)
                                     Next
-                                    myCurve = mySmooth.FindPolynomialLeastSquaresFit(lstPoints, Sensitivity)
+                                    ' Each block of Sensitivity points is replaced by its least squares line,
+                                    ' read at the points' own X values.
+                                    myCurve = mySmooth.FindPolynomialLeastSquaresFit(lstPoints, 1)
                                     For q = 0 To Sensitivity - 1
-                                        Graph.Series(i).Points(j + q).YValues(0) = myCurve(q)
+                                        Graph.Series(i).Points(j + q).YValues(0) = mySmooth.F(myCurve, lstPoints(q).X)
                                     Next
                                 Next
                             Catch
@@ -653,7 +657,7 @@ Public Class CFunctions
     Public Function FindTurnPoint(ByVal Graph As Chart, Optional ByVal AdjacentGraph As Chart = Nothing, Optional ByVal CompareVals As Boolean = False, Optional ByVal IsRoasting As Boolean = False) As TPointer
         Dim TP As TPointer
         Dim i As Integer
-        Dim Finder As Integer
+        Dim Finder As Double
         Dim Val As Double
         Dim TPindex As Integer
         Dim TempSeries As String
@@ -761,11 +765,14 @@ Public Class CFunctions
                 .isEnabled = rslt
                 Select Case TUnit 'Temp unit
                     Case 0 'C
-                        .FromTemp = lstRules.Items(rc).SubItems.Item(1).Text.Substring(0, lstRules.Items(rc).SubItems.Item(1).Text.Length - 2)
-                        .ToTemp = lstRules.Items(rc).SubItems.Item(2).Text.Substring(0, lstRules.Items(rc).SubItems.Item(2).Text.Length - 2)
+                        .FromTemp = lstRules.Items(rc).SubItems.Item(1).Text.Substring(0, lstRules.Items(rc).SubItems.Item(1).Text.Length - 1)
+                        .ToTemp = lstRules.Items(rc).SubItems.Item(2).Text.Substring(0, lstRules.Items(rc).SubItems.Item(2).Text.Length - 1)
                     Case 1 'F
-                        .FromTemp = fahrenheitToCelcius(CInt(lstRules.Items(rc).SubItems.Item(1).Text.Substring(0, lstRules.Items(rc).SubItems.Item(1).Text.Length - 2)), 2)
-                        .ToTemp = fahrenheitToCelcius(CInt(lstRules.Items(rc).SubItems.Item(2).Text.Substring(0, lstRules.Items(rc).SubItems.Item(2).Text.Length - 2)), 2)
+                        .FromTemp = fahrenheitToCelcius(CInt(lstRules.Items(rc).SubItems.Item(1).Text.Substring(0, lstRules.Items(rc).SubItems.Item(1).Text.Length - 1)), 2)
+                        .ToTemp = fahrenheitToCelcius(CInt(lstRules.Items(rc).SubItems.Item(2).Text.Substring(0, lstRules.Items(rc).SubItems.Item(2).Text.Length - 1)), 2)
+                    Case 2 'K
+                        .FromTemp = CDbl(lstRules.Items(rc).SubItems.Item(1).Text.Substring(0, lstRules.Items(rc).SubItems.Item(1).Text.Length - 1)) - 273.15
+                        .ToTemp = CDbl(lstRules.Items(rc).SubItems.Item(2).Text.Substring(0, lstRules.Items(rc).SubItems.Item(2).Text.Length - 1)) - 273.15
                 End Select
                 .Gas = lstRules.Items(rc).SubItems.Item(3).Text.Substring(0, lstRules.Items(rc).SubItems.Item(3).Text.Length - 1)
                 .Fan = lstRules.Items(rc).SubItems.Item(4).Text.Substring(0, lstRules.Items(rc).SubItems.Item(4).Text.Length - 1)

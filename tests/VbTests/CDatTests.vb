@@ -50,9 +50,9 @@ Public Class CDatTests
     <Fact>
     Public Sub ProfileLettersGoBothWays()
         For n = 1 To 26
-            If n <> 20 Then Assert.Equal(n, F.LetterToInt(F.IntToLetter(n)))
+            Assert.Equal(n, F.LetterToInt(F.IntToLetter(n)))
         Next
-        Assert.Equal({"A", "Q", ""}, {F.IntToLetter(10), F.IntToLetter(20), F.IntToLetter(99)})
+        Assert.Equal({"A", "Q", "Q2", ""}, {F.IntToLetter(10), F.IntToLetter(15), F.IntToLetter(20), F.IntToLetter(99)})
         Assert.Equal(0, F.LetterToInt("unknown"))
     End Sub
 
@@ -86,7 +86,10 @@ Public Class CDatTests
         F.SmoothGraph(chart, 3)
         Assert.Equal({2.0, 2, 2, 5, 5, 5}, Ys(a))
         Assert.Equal({1.0, 2, 3, 4, 5, 6}, Ys(column))
-        F.SmoothGraphNEW(chart, 3, "B")
+        ' Each block of three becomes its least squares line: 1, 4, 1 lies about the flat line at 2.
+        Dim d = Spline(chart, "D", 1, 4, 1, 10, 12, 14)
+        F.SmoothGraphNEW(chart, 3, "D")
+        Assert.Equal({2.0, 2, 2, 10, 12, 14}, Ys(d).Select(Function(y) Math.Round(y, 9)))
         Assert.Equal({2.0, 2, 2, 5, 5, 5}, Ys(a))
         Assert.Equal({1.0, 2, 3, 4, 5, 6}, Ys(column))
     End Sub
@@ -176,8 +179,8 @@ Public Class CDatTests
     End Sub
 
     <Theory>
-    <InlineData(0, "200°C", "220°C")>
-    <InlineData(1, "392°F", "428°F")>
+    <InlineData(0, "200C", "220C")>
+    <InlineData(1, "392F", "428F")>
     Public Sub RulesFromAListViewToItemsAndAString(unit As Integer, fromText As String, toText As String)
         Dim list As New ListView()
         list.Items.Add(New ListViewItem({"Active", fromText, toText, "50%", "60%", "70%", "2"}))
@@ -189,5 +192,8 @@ Public Class CDatTests
         Dim items = F.RulesToListviewItems(rules, unit)
         Assert.Equal({"Active", F.Deg(200, True, False, 0), F.Deg(220, True, False, 0), "50%", "60%", "70%", "2"}, items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))
         Assert.Equal("", items(1).Text)
+        list.Items.Clear()
+        list.Items.AddRange(items.ToArray())
+        Assert.Equal(text, F.RulesToString(F.ListviewToRules(list, unit)))
     End Sub
 End Class
