@@ -2,11 +2,12 @@ Imports CButton
 Imports CButton.Theme
 
 Public Class CButtonTests
-    ' Paints one button as a control's Paint would: a theme for the bounds, DrawTheme, DrawText.
-    Private Shared Function Paint(theme As String, state As States, caption As String) As Byte()
+    ' Paints one button as a control's Paint would: a theme for the bounds, DrawTheme, DrawText. The
+    ' bounds sit at location within the parent; the graphics start at the button's own corner.
+    Private Shared Function Paint(theme As String, state As States, caption As String, Optional location As Point = Nothing) As Byte()
         Using image As New Bitmap(90, 30), g = Graphics.FromImage(image)
             g.Clear(SystemColors.Control)
-            Dim e As New PaintEventArgs(g, New Rectangle(0, 0, 90, 30)), bounds = e.ClipRectangle
+            Dim e As New PaintEventArgs(g, New Rectangle(0, 0, 90, 30)), bounds As New Rectangle(location, e.ClipRectangle.Size)
             Dim font As New Font(FontFamily.GenericSansSerif, 9), tint = Color.SteelBlue, fore = Color.Black
             Select Case theme
                 Case "Aqua" : With New Aqua(bounds) : .DrawTheme(e, state, True, tint) : .DrawText(e, state, caption, font, fore) : End With
@@ -43,6 +44,16 @@ Public Class CButtonTests
         Assert.NotEqual(normal, Paint(theme, States.MouseDown, "Roast"))
         Assert.NotEqual(normal, Paint(theme, States.Disabled, "Roast"))
         Assert.NotEqual(Paint(theme, States.MouseDown, "Roast"), Paint(theme, States.Disabled, "Roast"))
+    End Sub
+
+    <Theory>
+    <InlineData("Aqua")>
+    <InlineData("LiquidChromeXP")>
+    <InlineData("SoftGlassXP")>
+    Public Sub EveryStatePaintsTheSameWhereverTheButtonSitsInItsParent(theme As String)
+        For Each state As States In [Enum].GetValues(GetType(States))
+            Assert.Equal(Paint(theme, state, "Roast"), Paint(theme, state, "Roast", New Point(40, 20)))
+        Next
     End Sub
 
     <Fact>

@@ -22,12 +22,14 @@ Public Class OfficeXP
         ' A 3-pixel inset on every side: DrawRectangle covers width+1 pixels, so on a 100x30
         ' button the frame spans x 3 to 96.
         e.Graphics.DrawRectangle(p, Rec.Left + 3, Rec.Top + 3, Rec.Width - 7, Rec.Height - 7)
+        p.Dispose()
     End Sub
 
     Private Sub DrawOver(ByVal e As PaintEventArgs)
         Dim Brush As New SolidBrush(Color_Renamed)
         Dim p As Pen
         e.Graphics.FillRectangle(Brush, Rec.Left, Rec.Top, Rec.Width, Rec.Height)
+        Brush.Dispose()
         Brush = New SolidBrush(Color.FromArgb(191, Color.White))
         ' The 1-pixel inset leaves a border of pure theme colour around the lightened fill.
         e.Graphics.FillRectangle(Brush, Rec.Left + 1, Rec.Top + 1, Rec.Width - 2, Rec.Height - 2)
@@ -35,7 +37,9 @@ Public Class OfficeXP
             p = New Pen(Color.FromArgb(128, Color.Black))
             p.DashStyle = Drawing2D.DashStyle.Dot
             e.Graphics.DrawRectangle(p, Rec.Left + 3, Rec.Top + 3, Rec.Width - 7, Rec.Height - 7)
+            p.Dispose()
         End If
+        Brush.Dispose()
     End Sub
 
     Private Sub DrawPressed(ByVal e As PaintEventArgs)
@@ -43,13 +47,16 @@ Public Class OfficeXP
         Dim p As Pen
         Brush = New SolidBrush(Color_Renamed)
         e.Graphics.FillRectangle(Brush, Rec.Left, Rec.Top, Rec.Width, Rec.Height)
+        Brush.Dispose()
         Brush = New SolidBrush(ColorEffects.ColorMath.OverlayColors(ColorEffects.ColorMath.BlendColors(Color.White, Color_Renamed, 75), Color.Black, 50))
         e.Graphics.FillRectangle(Brush, Rec.Left + 1, Rec.Top + 1, Rec.Width - 2, Rec.Height - 2)
         If Focused_Renamed = True Then
             p = New Pen(Color.FromArgb(128, Color.Black))
             p.DashStyle = Drawing2D.DashStyle.Dot
             e.Graphics.DrawRectangle(p, Rec.Left + 3, Rec.Top + 3, Rec.Width - 7, Rec.Height - 7)
+            p.Dispose()
         End If
+        Brush.Dispose()
     End Sub
 
     ''' <summary>
@@ -90,6 +97,7 @@ Public Class OfficeXP
                 ' Text offsets count from the paint origin, not from Rec.Left or Rec.Top. Pressed
                 ' text moves one pixel to 2,2, and its shadow sits one pixel beyond at 3,3.
                 e.Graphics.DrawString(text, font, Forecolor_Renamed, New RectangleF(3, 3, Rec.Width - 2, Rec.Height - 2), strFormat)
+                Forecolor_Renamed.Dispose()
             End If
             Forecolor_Renamed = New SolidBrush(forecolor)
             e.Graphics.DrawString(text, font, Forecolor_Renamed, New RectangleF(2, 2, Rec.Width - 2, Rec.Height - 2), strFormat)
@@ -101,10 +109,13 @@ Public Class OfficeXP
             If DrawText_Renamed Then
                 Forecolor_Renamed = New SolidBrush(Color.FromArgb(38, Color.Black))
                 e.Graphics.DrawString(text, font, Forecolor_Renamed, New RectangleF(2, 2, Rec.Width - 2, Rec.Height - 2), strFormat)
+                Forecolor_Renamed.Dispose()
             End If
             Forecolor_Renamed = New SolidBrush(forecolor)
             e.Graphics.DrawString(text, font, Forecolor_Renamed, New RectangleF(1, 1, Rec.Width - 2, Rec.Height - 2), strFormat)
         End If
+        Forecolor_Renamed.Dispose()
+        strFormat.Dispose()
     End Sub
 End Class
 End Namespace

@@ -63,6 +63,7 @@ Partial Public Class Aqua
                     ForeColorBrush = New SolidBrush(Color.FromArgb(89, Color.Black))
                     e.Graphics.DrawString(text, font, ForeColorBrush, _
                    New RectangleF(3, 3, _Bounds.Width - 2, _Bounds.Height - 2), GraphicsText)
+                    ForeColorBrush.Dispose()
                 End If
                 ForeColorBrush = New SolidBrush(forecolor)
                 e.Graphics.DrawString(text, font, ForeColorBrush, _
@@ -77,11 +78,14 @@ Partial Public Class Aqua
                     ForeColorBrush = New SolidBrush(Color.FromArgb(89, Color.Black))
                     e.Graphics.DrawString(text, font, ForeColorBrush, _
                    New RectangleF(2, 2, _Bounds.Width - 2, _Bounds.Height - 2), GraphicsText)
+                    ForeColorBrush.Dispose()
                 End If
                 ForeColorBrush = New SolidBrush(forecolor)
                 e.Graphics.DrawString(text, font, ForeColorBrush, _
                New RectangleF(1, 1, _Bounds.Width - 2, _Bounds.Height - 2), GraphicsText)
         End Select
+        ForeColorBrush.Dispose()
+        GraphicsText.Dispose()
     End Sub
 
     ''' <summary>
@@ -133,11 +137,13 @@ Partial Public Class Aqua
             brush = New SolidBrush(ColorMath.FromRgbClamped(201, 199, 186))
         End If
         DrawSmoothCorners(brush, New Rectangle(0, 0, _Bounds.Width, _Bounds.Height), b)
+        brush.Dispose()
     End Sub
 
     Private Sub DrawBorder(ByVal b As System.Windows.Forms.PaintEventArgs)
         Dim BorderBrush As New SolidBrush(ColorMath.FromRgbClamped(245, 244, 234))
-        DrawSmoothCorners(BorderBrush, New Rectangle(_Bounds.Left + 1, _Bounds.Top + 1, _Bounds.Width - 2, _Bounds.Height - 2), b)
+        DrawSmoothCorners(BorderBrush, New Rectangle(1, 1, _Bounds.Width - 2, _Bounds.Height - 2), b)
+        BorderBrush.Dispose()
     End Sub
 
     Private Sub DrawBackCover(ByVal b As PaintEventArgs)
@@ -153,12 +159,13 @@ Partial Public Class Aqua
             .Positions = New Single() {0.0F, 0.5F, 1.0F}
         End With
         Grad2 = New LinearGradientBrush( _
-        New Point(_Bounds.Left + 1, _Bounds.Top), _
-        New Point(_Bounds.Left + 1, _Bounds.Top + _Bounds.Height - 1), _
+        New Point(1, 0), _
+        New Point(1, _Bounds.Height - 1), _
         ColorMath.BlendColors(Color.Black, SetThemeColor, 25), _
         ColorMath.BlendColors(Color.Black, SetThemeColor, 25))
         Grad2.InterpolationColors = c
-        DrawSmoothCorners(Grad2, New Rectangle(_Bounds.Left + 1, _Bounds.Top + 1, _Bounds.Width - 2, _Bounds.Height - 2), b)
+        DrawSmoothCorners(Grad2, New Rectangle(1, 1, _Bounds.Width - 2, _Bounds.Height - 2), b)
+        Grad2.Dispose()
     End Sub
 
 #End Region

@@ -7,11 +7,12 @@ Partial Public Class Aqua
     ''' </summary>
     Private Sub DrawCover(ByVal b As PaintEventArgs)
         Dim Grad As New Drawing2D.LinearGradientBrush( _
-        New Point(_Bounds.Left + 1, _Bounds.Top), _
-        New Point(_Bounds.Left + 1, _Bounds.Top + _Bounds.Height - 1), _
+        New Point(1, 0), _
+        New Point(1, _Bounds.Height - 1), _
         ColorEffects.ColorMath.BlendColors(Color.White, SetThemeColor, 50), _
         SetThemeColor)
-        DrawSmoothCorners(Grad, New Rectangle(_Bounds.Left + 1, _Bounds.Top + 1, _Bounds.Width - 2, _Bounds.Height - 2), b)
+        DrawSmoothCorners(Grad, New Rectangle(1, 1, _Bounds.Width - 2, _Bounds.Height - 2), b)
+        Grad.Dispose()
     End Sub
 
     ''' <summary>
@@ -19,11 +20,12 @@ Partial Public Class Aqua
     ''' </summary>
     Private Sub DrawTopCover(ByVal b As PaintEventArgs)
         Dim Grad As New Drawing2D.LinearGradientBrush( _
-        New Point(_Bounds.Left + 1, _Bounds.Top), _
-        New Point(_Bounds.Left + 1, _Bounds.Top + _Bounds.Height - 1), _
+        New Point(1, 0), _
+        New Point(1, _Bounds.Height - 1), _
         ColorEffects.ColorMath.BlendColors(Color.White, SetThemeColor, 75), _
         ColorEffects.ColorMath.BlendColors(Color.White, SetThemeColor, 30))
-        DrawSmoothCorners(Grad, New Rectangle(_Bounds.Left + 1, _Bounds.Top + 1, _Bounds.Width - 2, _Bounds.Height - 2), b)
+        DrawSmoothCorners(Grad, New Rectangle(1, 1, _Bounds.Width - 2, _Bounds.Height - 2), b)
+        Grad.Dispose()
     End Sub
 
 End Class

@@ -87,6 +87,7 @@ Public Class Hover3D
                     ' Text rectangles start at fixed offsets from the graphics origin, not from
                     ' WRc.Left and WRc.Top.
                     e.Graphics.DrawString(text, font, brush, New RectangleF(3, 3, WRc.Width - 2, WRc.Height - 2), textstring)
+                    brush.Dispose()
                 End If
                 brush = New SolidBrush(forecolor)
                 ' The pressed caption sits one pixel lower and further right than normal, and its
@@ -99,10 +100,13 @@ Public Class Hover3D
                 If txtfx = True Then
                     brush = New SolidBrush(Color.FromArgb(38, Color.Black))
                     e.Graphics.DrawString(text, font, brush, New RectangleF(2, 2, WRc.Width - 2, WRc.Height - 2), textstring)
+                    brush.Dispose()
                 End If
                 brush = New SolidBrush(forecolor)
                 e.Graphics.DrawString(text, font, brush, New RectangleF(1, 1, WRc.Width - 2, WRc.Height - 2), textstring)
         End Select
+        brush.Dispose()
+        textstring.Dispose()
     End Sub
 
 

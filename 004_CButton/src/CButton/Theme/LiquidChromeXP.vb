@@ -57,7 +57,7 @@ Public Class LiquidChromeXP
 
     Private Sub DrawGradientBack(ByVal b As PaintEventArgs)
         Dim Gradient As Brush = New SolidBrush(Color.FromArgb(245, 244, 234))
-        GradRect(Gradient, 3, New Rectangle(Rectangle.Left + 1, Rectangle.Top + 1, Rectangle.Width - 2, Rectangle.Height - 2), b)
+        GradRect(Gradient, 3, New Rectangle(1, 1, Rectangle.Width - 2, Rectangle.Height - 2), b)
     End Sub
 
     Private Sub DrawPressed(ByVal b As PaintEventArgs)
@@ -222,6 +222,7 @@ Public Class LiquidChromeXP
                 ' right of the caption.
                 textcolor = New SolidBrush(Color.FromArgb(128, Color.White))
                 e.Graphics.DrawString(text, font, textcolor, New RectangleF(3, 3, Rectangle.Width - 2, Rectangle.Height - 2), StrFormat)
+                textcolor.Dispose()
             End If
             textcolor = New SolidBrush(forecolor)
             e.Graphics.DrawString(text, font, textcolor, New RectangleF(2, 2, Rectangle.Width - 2, Rectangle.Height - 2), StrFormat)
@@ -233,10 +234,13 @@ Public Class LiquidChromeXP
             If TextEffect Then
                 textcolor = New SolidBrush(Color.FromArgb(128, Color.White))
                 e.Graphics.DrawString(text, font, textcolor, New RectangleF(2, 2, Rectangle.Width - 2, Rectangle.Height - 2), StrFormat)
+                textcolor.Dispose()
             End If
             textcolor = New SolidBrush(forecolor)
             e.Graphics.DrawString(text, font, textcolor, New RectangleF(1, 1, Rectangle.Width - 2, Rectangle.Height - 2), StrFormat)
         End If
+        textcolor.Dispose()
+        StrFormat.Dispose()
     End Function
 End Class
 End Namespace

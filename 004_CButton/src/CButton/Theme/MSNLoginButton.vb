@@ -282,6 +282,7 @@ Public Class MSNLoginButton
                     textBrush = New SolidBrush(Color.FromArgb(64, 100, 127, 205))
 
                     e.Graphics.DrawString(text, font, textBrush, New RectangleF(Owner_Renamed.Left + 4, Owner_Renamed.Top + 4, Owner_Renamed.Width - 5, Owner_Renamed.Height - 2), sf)
+                    textBrush.Dispose()
 
                 End If
 
@@ -304,6 +305,7 @@ Public Class MSNLoginButton
                     textBrush = New SolidBrush(Color.FromArgb(64, 100, 127, 205))
 
                     e.Graphics.DrawString(text, font, textBrush, New RectangleF(Owner_Renamed.Left + 3, Owner_Renamed.Top + 3, Owner_Renamed.Width - 5, Owner_Renamed.Height - 2), sf)
+                    textBrush.Dispose()
 
                 End If
 
@@ -318,6 +320,7 @@ Public Class MSNLoginButton
                     textBrush = New SolidBrush(Color.FromArgb(64, 47, 74, 143))
 
                     e.Graphics.DrawString(text, font, textBrush, New RectangleF(Owner_Renamed.Left + 3, Owner_Renamed.Top + 3, Owner_Renamed.Width - 5, Owner_Renamed.Height - 2), sf)
+                    textBrush.Dispose()
 
                 End If
 
@@ -326,6 +329,8 @@ Public Class MSNLoginButton
                 e.Graphics.DrawString(text, font, textBrush, New RectangleF(Owner_Renamed.Left + 2, Owner_Renamed.Top + 2, Owner_Renamed.Width - 5, Owner_Renamed.Height - 2), sf)
 
         End Select
+        textBrush.Dispose()
+        sf.Dispose()
 
         Return Nothing
 

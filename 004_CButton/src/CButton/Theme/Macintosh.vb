@@ -29,6 +29,7 @@ Public Class Macintosh
     Private Sub drawmac1(g As PaintEventArgs)
         Dim b As New SolidBrush(ColorMath.BlendColors(Color.Black, ColorMath.SoftLightColors(lthmC, Color.Black, 100), 50))
         Me.drawborder1(b, New Rectangle(Border.Left, Border.Top, Border.Width, Border.Height), g)
+        b.Dispose()
     End Sub
 
     Private Sub drawmac(g As PaintEventArgs)
@@ -119,6 +120,7 @@ Public Class Macintosh
                 ' offset 1px down and right.
                 e.Graphics.DrawString(text, font, b, _
                                       New RectangleF(3, 3, Border.Width - 2, Border.Height - 2), sf)
+                b.Dispose()
             End If
             b = New SolidBrush(forecolor)
             ' While pressed, the caption moves 1px right and down, from (1,1) to (2,2).
@@ -129,6 +131,7 @@ Public Class Macintosh
             b = New SolidBrush(Color.FromArgb(128, Color.White))
             e.Graphics.DrawString(text, font, b, _
                                   New RectangleF(3, 3, Border.Width - 2, Border.Height - 2), sf)
+            b.Dispose()
             b = New SolidBrush(Color.FromKnownColor(KnownColor.GrayText))
             e.Graphics.DrawString(text, font, b, _
                                   New RectangleF(1, 1, Border.Width - 2, Border.Height - 2), sf)
@@ -137,11 +140,14 @@ Public Class Macintosh
                 b = New SolidBrush(Color.FromArgb(128, Color.White))
                 e.Graphics.DrawString(text, font, b, _
                                       New RectangleF(2, 2, Border.Width - 2, Border.Height - 2), sf)
+                b.Dispose()
             End If
             b = New SolidBrush(forecolor)
             e.Graphics.DrawString(text, font, b, _
                                   New RectangleF(1, 1, Border.Width - 2, Border.Height - 2), sf)
         End If
+        b.Dispose()
+        sf.Dispose()
     End Sub
 End Class
 End Namespace

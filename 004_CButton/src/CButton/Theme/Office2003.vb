@@ -166,6 +166,7 @@ Public Class Office2003
                 ' down and right, before the caption, so the caption paints over it.
                 SolidBrush1 = New SolidBrush(Color.FromArgb(38, Color.Black))
                 e.Graphics.DrawString(text, font, SolidBrush1, New RectangleF(3, 3, SizeBounds.Width - 2, SizeBounds.Height - 2), sF)
+                SolidBrush1.Dispose()
             End If
             SolidBrush1 = New SolidBrush(forecolor)
             e.Graphics.DrawString(text, font, SolidBrush1, New RectangleF(2, 2, SizeBounds.Width - 2, SizeBounds.Height - 2), sF)
@@ -178,10 +179,13 @@ Public Class Office2003
             If UseTextEffect = True Then
                 SolidBrush1 = New SolidBrush(Color.FromArgb(38, Color.Black))
                 e.Graphics.DrawString(text, font, SolidBrush1, New RectangleF(2, 2, SizeBounds.Width - 2, SizeBounds.Height - 2), sF)
+                SolidBrush1.Dispose()
             End If
             SolidBrush1 = New SolidBrush(forecolor)
             e.Graphics.DrawString(text, font, SolidBrush1, New RectangleF(1, 1, SizeBounds.Width - 2, SizeBounds.Height - 2), sF)
         End If
+        SolidBrush1.Dispose()
+        sF.Dispose()
     End Sub
 End Class
 End Namespace

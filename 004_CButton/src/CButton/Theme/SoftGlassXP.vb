@@ -53,13 +53,14 @@ Public Class SoftGlassXP
                 DarkBrush = New SolidBrush(ColorMath.BlendColors(Color.Black, tcolor, 45))
         End Select
         GetTop(DarkBrush, 4, (New Rectangle(0, 0, mainsize.Width, mainsize.Height)), e)
+        DarkBrush.Dispose()
     End Sub
 
     Private Sub DoOuter(ByVal e As System.Windows.Forms.PaintEventArgs)
         Dim LightBrush As Brush = New SolidBrush(ColorMath.FromRgbClamped(245, 244, 234))
-        ' This is the only layer that offsets by the rectangle's Left and Top. The other layers
-        ' assume the origin is 0,0.
-        GetTop(LightBrush, 3, (New Rectangle(mainsize.Left + 1, mainsize.Top + 1, mainsize.Width - 2, mainsize.Height - 2)), e)
+        ' Like the other layers, this one is drawn from the origin 0,0, one pixel inside the base.
+        GetTop(LightBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
+        LightBrush.Dispose()
     End Sub
 
     Private Sub DoBorder(ByVal e As System.Windows.Forms.PaintEventArgs)
@@ -76,9 +77,11 @@ Public Class SoftGlassXP
         ' face lighter.
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 50), Color.Black, 60), Color.White, 100), Color.White, 60))
         GetTop(TopBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
+        TopBrush.Dispose()
 
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 50), Color.White, 60), Color.Black, 60))
         GetTop(TopBrush, 3, (New Rectangle(2, 2, mainsize.Width - 3, mainsize.Height - 3)), e)
+        TopBrush.Dispose()
 
         Color1 = ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 50), Color.Black, 60), Color.White, 100)
         Color2 = ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 50), ColorMath.FromRgbClamped(52, 52, 52), 60)
@@ -97,6 +100,7 @@ Public Class SoftGlassXP
         LowerBrush.InterpolationColors = blend
         LowerBrush.GammaCorrection = True
         GetTop(LowerBrush, 2, (New Rectangle(2, 2, mainsize.Width - 4, mainsize.Height - 4)), e)
+        LowerBrush.Dispose()
     End Sub
 
     Private Sub DoFocus(ByVal e As System.Windows.Forms.PaintEventArgs)
@@ -111,9 +115,11 @@ Public Class SoftGlassXP
 
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.Black, 60), Color.White, 100), Color.White, 60))
         GetTop(TopBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
+        TopBrush.Dispose()
 
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 60), Color.Black, 60))
         GetTop(TopBrush, 3, (New Rectangle(2, 2, mainsize.Width - 3, mainsize.Height - 3)), e)
+        TopBrush.Dispose()
 
         Color1 = ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.Black, 60), Color.White, 100)
         Color2 = ColorMath.SoftLightColors(tcolor, ColorMath.FromRgbClamped(52, 52, 52), 60)
@@ -128,6 +134,7 @@ Public Class SoftGlassXP
         LowerBrush.InterpolationColors = blend
         LowerBrush.GammaCorrection = True
         GetTop(LowerBrush, 2, (New Rectangle(2, 2, mainsize.Width - 4, mainsize.Height - 4)), e)
+        LowerBrush.Dispose()
     End Sub
 
     Private Sub DoNormal(ByVal e As System.Windows.Forms.PaintEventArgs)
@@ -140,9 +147,11 @@ Public Class SoftGlassXP
 
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.Black, 60), Color.White, 100), Color.White, 60))
         GetTop(TopBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
+        TopBrush.Dispose()
 
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 60), Color.Black, 60))
         GetTop(TopBrush, 3, (New Rectangle(2, 2, mainsize.Width - 3, mainsize.Height - 3)), e)
+        TopBrush.Dispose()
 
         Color1 = ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.Black, 60), Color.White, 100)
         Color2 = ColorMath.SoftLightColors(tcolor, ColorMath.FromRgbClamped(52, 52, 52), 60)
@@ -158,6 +167,7 @@ Public Class SoftGlassXP
         LowerBrush.GammaCorrection = True
 
         GetTop(LowerBrush, 2, (New Rectangle(2, 2, mainsize.Width - 4, mainsize.Height - 4)), e)
+        LowerBrush.Dispose()
     End Sub
 
     Private Sub DoMouseDown(ByVal e As System.Windows.Forms.PaintEventArgs)
@@ -174,9 +184,11 @@ Public Class SoftGlassXP
         ' white, so the face darkens downwards.
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 40), Color.Black, 100), Color.Black, 50))
         GetTop(TopBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
+        TopBrush.Dispose()
 
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.Black, 60), Color.White, 100))
         GetTop(TopBrush, 3, (New Rectangle(2, 2, mainsize.Width - 3, mainsize.Height - 3)), e)
+        TopBrush.Dispose()
 
         Color1 = ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 40), Color.Black, 100)
         Color2 = ColorMath.SoftLightColors(tcolor, ColorMath.FromRgbClamped(203, 203, 203), 60)
@@ -191,6 +203,7 @@ Public Class SoftGlassXP
         LowerBrush.InterpolationColors = blend
         LowerBrush.GammaCorrection = True
         GetTop(LowerBrush, 2, (New Rectangle(2, 2, mainsize.Width - 4, mainsize.Height - 4)), e)
+        LowerBrush.Dispose()
     End Sub
 
     ''' <summary>
@@ -238,6 +251,7 @@ Public Class SoftGlassXP
                 ' Alpha 76 of 255 gives a black shadow at roughly 30% opacity.
                 SBrush = New SolidBrush(Color.FromArgb(76, Color.Black))
                 e.Graphics.DrawString(text, font, SBrush, New RectangleF(3, 3, mainsize.Width - 2, mainsize.Height - 2), stringFormat)
+                SBrush.Dispose()
             End If
             SBrush = New SolidBrush(forecolor)
             e.Graphics.DrawString(text, font, SBrush, New RectangleF(2, 2, mainsize.Width - 2, mainsize.Height - 2), stringFormat)
@@ -248,10 +262,13 @@ Public Class SoftGlassXP
             If TextFx Then
                 SBrush = New SolidBrush(Color.FromArgb(76, Color.Black))
                 e.Graphics.DrawString(text, font, SBrush, New RectangleF(2, 2, mainsize.Width - 2, mainsize.Height - 2), stringFormat)
+                SBrush.Dispose()
             End If
             SBrush = New SolidBrush(forecolor)
             e.Graphics.DrawString(text, font, SBrush, New RectangleF(1, 1, mainsize.Width - 2, mainsize.Height - 2), stringFormat)
         End If
+        SBrush.Dispose()
+        stringFormat.Dispose()
     End Sub
 End Class
 End Namespace

@@ -52,10 +52,12 @@ Public Class WindowsXP
         ' This outermost layer is drawn first. Every state layer is inset by one pixel, so only a
         ' one-pixel ring of this colour stays visible.
         DrawControlBox(borderBrush, 2, New Rectangle(rectBounds.Left, rectBounds.Top, rectBounds.Width, rectBounds.Height), ee)
+        borderBrush.Dispose()
     End Sub
     Private Sub DrawBorderLayer2(ByVal ee As System.Windows.Forms.PaintEventArgs)
         Dim fillBrush As Brush = New SolidBrush(ColorMath.FromRgbClamped(245, 244, 234))
         DrawControlBox(fillBrush, 1, New Rectangle(rectBounds.Left + 1, rectBounds.Top + 1, rectBounds.Width - 2, rectBounds.Height - 2), ee)
+        fillBrush.Dispose()
     End Sub
 
     Private Sub DrawBorder1(ByVal ee As System.Windows.Forms.PaintEventArgs)
@@ -261,6 +263,7 @@ Public Class WindowsXP
                     ' and right before the main text, so only its offset edge shows.
                     textBrush = New SolidBrush(Color.FromArgb(191, Color.White))
                     e.Graphics.DrawString(text, font, textBrush, New RectangleF(3, 3, rectBounds.Width - 2, rectBounds.Height - 2), format)
+                    textBrush.Dispose()
                 End If
                 textBrush = New SolidBrush(forecolor)
                 ' Pressed text sits at (2,2) rather than (1,1), so the caption moves with the
@@ -275,10 +278,13 @@ Public Class WindowsXP
                 If TextFX Then
                     textBrush = New SolidBrush(Color.FromArgb(191, Color.White))
                     e.Graphics.DrawString(text, font, textBrush, New RectangleF(2, 2, rectBounds.Width - 2, rectBounds.Height - 2), format)
+                    textBrush.Dispose()
                 End If
                 textBrush = New SolidBrush(forecolor)
                 e.Graphics.DrawString(text, font, textBrush, New RectangleF(1, 1, rectBounds.Width - 2, rectBounds.Height - 2), format)
         End Select
+        textBrush.Dispose()
+        format.Dispose()
     End Sub
 
 End Class
