@@ -7,9 +7,9 @@ set -u
 here=$(cd "$(dirname "$0")" && pwd)
 root=$(cd "$here/../.." && pwd)
 hex=$(realpath "$1"); shift
-exe=$root/001_CFUpdater/src/bin/Debug/net48/CFUpdater.exe
+exe=$root/src/CFUpdater/bin/Debug/net48/CFUpdater.exe
 run=$root/run/roaster
-[ -e "$exe" ] || dotnet build "$root/001_CFUpdater/src/CFUpdater.csproj" -nologo -v q > /dev/null
+[ -e "$exe" ] || dotnet build "$root/src/CFUpdater/CFUpdater.csproj" -nologo -v q > /dev/null
 mkdir -p "$run" && cd "$run" || exit 1
 rm -f "$(dirname "$exe")/OK.dat" received.bin COM5 device.pty
 

@@ -86,7 +86,7 @@ public class FlashUpdateTests
             Assert.Equal(0, run.ExitCode);
         }
         Assert.Equal(expected, File.ReadAllBytes(Path.Combine(root, "run/roaster/received.bin")));
-        Assert.True(File.Exists(Path.Combine(root, "001_CFUpdater/src/bin/Debug/net48/OK.dat")));
+        Assert.True(File.Exists(Path.Combine(root, "src/CFUpdater/bin/Debug/net48/OK.dat")));
     }
 
     [Fact]
@@ -104,7 +104,7 @@ public class FlashUpdateTests
             Assert.Contains("received 0 pages", run.StandardOutput.ReadToEnd());
             Assert.True(run.WaitForExit(60000));
         }
-        Assert.False(File.Exists(Path.Combine(root, "001_CFUpdater/src/bin/Debug/net48/OK.dat")));
+        Assert.False(File.Exists(Path.Combine(root, "src/CFUpdater/bin/Debug/net48/OK.dat")));
     }
 
     [Fact]
