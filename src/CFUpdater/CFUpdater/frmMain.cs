@@ -1,5 +1,4 @@
 using System;
-using System.Linq;
 using System.Text;
 using System.Windows.Forms;
 using System.IO;
@@ -75,15 +74,15 @@ namespace CFUpdater
         {
             if ((ch >= '0') && (ch <= '9'))
             {
-                return (byte)(((byte)ch) - 48);
+                return (byte)(ch - 48);
             }
             if ((ch >= 'A') && (ch <= 'F'))
             {
-                return (byte)(((byte)(ch - 'A')) + 10);
+                return (byte)(ch - 'A' + 10);
             }
             if ((ch >= 'a') && (ch <= 'f'))
             {
-                return (byte)(((byte)(ch - 'a')) + 10);
+                return (byte)(ch - 'a' + 10);
             }
             return 0;
         }
@@ -634,7 +633,7 @@ namespace CFUpdater
                 // IDENTIFIER RECEIVED.
                 if (ch == 'U')
                 {
-                    CommWriteByte((byte)0x55);
+                    CommWriteByte(0x55);
                 }
                 if (ch == '>')
                 {
@@ -941,7 +940,7 @@ namespace CFUpdater
             }
 
             StringBuilder sb = new StringBuilder();
-            for (int i = 2; i < args.Count<string>(); i++)
+            for (int i = 2; i < args.Length; i++)
             {
                 sb.Append(args[i] + " ");
             }
