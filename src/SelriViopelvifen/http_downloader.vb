@@ -10,7 +10,7 @@ Imports System.Windows.Forms
 Public Class http_downloader
     Inherits System.ComponentModel.Component
 
-    Private strm As New http_collection()
+    Private queue As New http_collection()
     Public WithEvents ProgressBar As ProgressBar
     Private bStopped As Boolean = False
     Public Event DownloadFailed(sender As Object, item As http_downloaderItem, ex As Exception)
@@ -55,7 +55,7 @@ Public Class http_downloader
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Content)> _
     Public ReadOnly Property DownloadURLitems() As http_collection
         Get
-            Return strm
+            Return queue
         End Get
     End Property
 
@@ -76,28 +76,28 @@ Public Class http_downloader
     Public Function Download() As Boolean
         ' An empty queue, including the one left after the last file, raises DownloadComplete with
         ' no item.
-        If strm.Count = 0 Then
+        If queue.Count = 0 Then
             RaiseEvent DownloadComplete(Me, Nothing)
             Return True
         End If
-        Dim Item = strm(0)
+        Dim Item = queue(0)
         Dim fs As Stream = Nothing
         Dim resp As HttpWebResponse = Nothing
         Dim req As HttpWebRequest
         req = DirectCast(WebRequest.Create(Item.DownloadURL), HttpWebRequest)
         Dim cFile = Item.Filename()
         Dim dLocation As String = Item.Folder()
-        Dim freq As FileWebRequest
-        Dim xresp As FileWebResponse
+        Dim fileReq As FileWebRequest
+        Dim fileResp As FileWebResponse
         ' Compares the local file's length with the server's ContentLength. A file at least as
         ' long counts as done and gets EndFileDownload without StartedFileDownload. Any error
         ' here, such as a missing file, is swallowed and the download goes ahead.
         Try
             ' Folder and file name are joined without a separator, so Folder must end with one.
-            freq = DirectCast(WebRequest.Create(dLocation + cFile), FileWebRequest)
-            xresp = DirectCast(freq.GetResponse(), FileWebResponse)
-            Dim clength As Long = xresp.ContentLength
-            xresp.Close()
+            fileReq = DirectCast(WebRequest.Create(dLocation + cFile), FileWebRequest)
+            fileResp = DirectCast(fileReq.GetResponse(), FileWebResponse)
+            Dim clength As Long = fileResp.ContentLength
+            fileResp.Close()
             ' The server's response is closed at once, so that it holds no connection.
             Dim slength As Long
             Using check = req.GetResponse()
@@ -105,12 +105,12 @@ Public Class http_downloader
             End Using
             If clength >= slength Then
                 RaiseEvent EndFileDownload(Me, Item)
-                strm.Remove(Item)
+                queue.Remove(Item)
                 Thread.Sleep(100)
                 Return Download()
             End If
-            freq = Nothing
-            xresp = Nothing
+            fileReq = Nothing
+            fileResp = Nothing
         Catch
         End Try
         Try
@@ -124,7 +124,7 @@ Public Class http_downloader
                 ' Writing continues after the bytes already on disk, and only the rest is asked for.
                 If System.IO.File.Exists(dLocation + cFile) Then
                     fs.Close()
-                    iStartPos = (DirectCast(New FileInfo(dLocation + cFile), FileInfo)).Length
+                    iStartPos = New FileInfo(dLocation + cFile).Length
                     fs = New FileStream(dLocation + cFile, FileMode.Open, [FileAccess].Write, FileShare.Write)
                     fs.Seek(iStartPos, System.IO.SeekOrigin.Current)
                 Else
@@ -165,7 +165,7 @@ Public Class http_downloader
                 bStopped = False
                 Return True
             End If
-            strm.Remove(Item)
+            queue.Remove(Item)
             ' Pauses 100 ms before the next file.
             Thread.Sleep(100)
             Download()
