@@ -12,7 +12,7 @@ Public Class CSettings
     ''' Path used by ReadFile and UpdateSettings. Set SettingsFile before calling Refresh,
     ''' UpdateSettings or SetAlltoDefault.
     ''' </summary>
-    Dim WindowSettingsFile As String
+    Dim mSettingsFile As String
     ''' <summary>
     ''' Stored as Int32, not Boolean. A Show flag set through its property holds -1, the field
     ''' default holds 1, and both read back as True.
@@ -204,10 +204,10 @@ Public Class CSettings
     ''' </summary>
     Public Property SettingsFile() As String
         Get
-            Return WindowSettingsFile
+            Return mSettingsFile
         End Get
         Set(ByVal value As String)
-            WindowSettingsFile = value
+            mSettingsFile = value
             If File.Exists(value) Then
                 ReadFile()
             Else
@@ -526,14 +526,14 @@ Public Class CSettings
         Dim TempD8 As String() = Nothing
         Dim TempD9 As String() = Nothing
         Dim TempD10 As String() = Nothing
-        Dim ff As String()
+        Dim RuleTokens As String()
         Dim Counter As Integer
         Dim rule As CFunctions.Rule
         Dim RuleData As String()
 
         ' The reader is closed before parsing starts, so SetAlltoDefault can rewrite the file from
         ' the Catch.
-        SettingsFile = New StreamReader(WindowSettingsFile)
+        SettingsFile = New StreamReader(mSettingsFile)
         SettBuff = SettingsFile.ReadToEnd
         SettingsFile.Close()
         SettingsFile.Dispose()
@@ -717,12 +717,12 @@ Public Class CSettings
             ' Rules are read from index 40 as RulesToString writes them: seven comma-terminated
             ' values a rule.
             If T.Count > 40 Then
-                ff = Split(T(40), ",")
+                RuleTokens = Split(T(40), ",")
                 ' The last piece of the split is the empty one after the final comma.
-                For Counter = 0 To ff.Count - 8 Step 7
+                For Counter = 0 To RuleTokens.Count - 8 Step 7
                     rule = New CFunctions.Rule
-                    RuleData = ff.Skip(Counter).ToArray()
-                    If ff.Count > 0 Then
+                    RuleData = RuleTokens.Skip(Counter).ToArray()
+                    If RuleTokens.Count > 0 Then
                         rule.isEnabled = CInt(RuleData(0))
                         rule.FromTemp = CInt(RuleData(1))
                         rule.ToTemp = CInt(RuleData(2))
@@ -751,7 +751,7 @@ Public Class CSettings
     Public Sub UpdateSettings()
         ' False truncates the file. Opening happens outside the Try, so a failure to open reaches
         ' the caller.
-        Dim SettingsFile As New StreamWriter(WindowSettingsFile, False)
+        Dim SettingsFile As New StreamWriter(mSettingsFile, False)
         Try
             FirstRun = 0
             SettingsFile.WriteLine(MaxBT)
@@ -825,7 +825,7 @@ Public Class CSettings
         MaxET = 270
         MaxFT = 270
         ' The reset load temperature is 265, while the field starts at 270.
-        mLoadTemp = 265
+        mLoadTemp = DefLoadTemp
         mWindowX = 10
         mWindowY = 10
         mWindowSizeX = 907
@@ -946,20 +946,20 @@ Public Class CSettings
                     Case 0
                         ' Drops the two-character unit suffix, e.g. "200°C" becomes 200. Text
                         ' shorter than two characters makes Substring throw.
-                        .FromTemp = CInt(lstRules.Items(ii).SubItems(1).Text.Substring(0, CType(lstRules.Items(ii).SubItems(1).Text.Length, Integer) - 2))
-                        .ToTemp = CInt(lstRules.Items(ii).SubItems(2).Text.Substring(0, CType(lstRules.Items(ii).SubItems(2).Text.Length, Integer) - 2))
+                        .FromTemp = CInt(lstRules.Items(ii).SubItems(1).Text.Substring(0, lstRules.Items(ii).SubItems(1).Text.Length - 2))
+                        .ToTemp = CInt(lstRules.Items(ii).SubItems(2).Text.Substring(0, lstRules.Items(ii).SubItems(2).Text.Length - 2))
                     Case 1
                         ' Fahrenheit text is converted so the rules hold Celsius, e.g. "392°F"
                         ' gives (392-32)/1.8 = 200. A TempUnit other than 0 or 1 leaves FromTemp
                         ' and ToTemp at the Rule defaults.
-                        .FromTemp = CInt(Tem32CF(CInt(lstRules.Items(ii).SubItems(1).Text.Substring(0, CType(lstRules.Items(ii).SubItems(1).Text.Length, Integer) - 2)), 2))
-                        .ToTemp = CInt(Tem32CF(CInt(lstRules.Items(ii).SubItems(2).Text.Substring(0, CType(lstRules.Items(ii).SubItems(2).Text.Length, Integer) - 2)), 2))
+                        .FromTemp = CInt(FahrenheitToCelsius(CInt(lstRules.Items(ii).SubItems(1).Text.Substring(0, lstRules.Items(ii).SubItems(1).Text.Length - 2)), 2))
+                        .ToTemp = CInt(FahrenheitToCelsius(CInt(lstRules.Items(ii).SubItems(2).Text.Substring(0, lstRules.Items(ii).SubItems(2).Text.Length - 2)), 2))
                 End Select
 
                 ' Drops one trailing character, e.g. "50%" becomes 50.
-                .Gas = CInt(lstRules.Items(ii).SubItems(3).Text.Substring(0, CType(lstRules.Items(ii).SubItems(3).Text.Length, Integer) - 1))
-                .Fan = CInt(lstRules.Items(ii).SubItems(4).Text.Substring(0, CType(lstRules.Items(ii).SubItems(4).Text.Length, Integer) - 1))
-                .DrumSpeed = CInt(lstRules.Items(ii).SubItems(5).Text.Substring(0, CType(lstRules.Items(ii).SubItems(5).Text.Length, Integer) - 1))
+                .Gas = CInt(lstRules.Items(ii).SubItems(3).Text.Substring(0, lstRules.Items(ii).SubItems(3).Text.Length - 1))
+                .Fan = CInt(lstRules.Items(ii).SubItems(4).Text.Substring(0, lstRules.Items(ii).SubItems(4).Text.Length - 1))
+                .DrumSpeed = CInt(lstRules.Items(ii).SubItems(5).Text.Substring(0, lstRules.Items(ii).SubItems(5).Text.Length - 1))
                 ' Read as a plain number with no suffix.
                 .Instances = CInt(lstRules.Items(ii).SubItems(6).Text)
             End With
@@ -994,11 +994,11 @@ Public Class CSettings
     End Function
 
     ''' <summary>
-    ''' Converts Fahrenheit to Celsius and rounds to x decimals, e.g. 213 gives 100.56. The caller's
+    ''' Converts Fahrenheit to Celsius and rounds to Decimals places, e.g. 213 gives 100.56. The caller's
     ''' CInt then rounds that to 101, and halves go to the even number.
     ''' </summary>
-    Private Function Tem32CF(ByVal C As Double, Optional ByVal x As Integer = 2) As Double
-        Return Math.Round(((C - 32) / 1.8), x)
+    Private Function FahrenheitToCelsius(ByVal Fahrenheit As Double, Optional ByVal Decimals As Integer = 2) As Double
+        Return Math.Round(((Fahrenheit - 32) / 1.8), Decimals)
     End Function
 
 End Class
