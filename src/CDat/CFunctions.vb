@@ -150,9 +150,7 @@ Public Class CFunctions
     End Function
 
     Public Function IntToLetter(ByVal ProfNum As Integer) As String
-        Dim Letter As Integer
-        Letter = ProfNum
-        Select Case Letter
+        Select Case ProfNum
             Case 10 : Return "A"
             Case 24 : Return "B"
             Case 16 : Return "Double Q"
@@ -227,12 +225,10 @@ Public Class CFunctions
     Public Function Deg(ByVal Celcius As Double, Optional ByVal ShowUnit As Boolean = True, Optional ByVal JustShowType As Boolean = False, Optional ByVal decimals As Integer = 2, Optional ByVal isROR As Boolean = False) As String
         Dim tmpdbl As Double
         Dim strUnit As String
-        Dim intTempType As Integer
 
         strUnit = "C"
-        intTempType = TempUnit
 
-        Select Case intTempType
+        Select Case TempUnit
             Case 0 '"C"
                 tmpdbl = Celcius
             Case 1 '"F"
@@ -261,7 +257,6 @@ Public Class CFunctions
     End Function
 
     Public Function CalcMode(ByVal NumList As List(Of Double)) As Double
-        Dim SecondArraySort() As String
         Dim count As Double
         Dim NewNumber As Double
         Dim ModeNumber As Double
@@ -388,9 +383,7 @@ Public Class CFunctions
         End Try
     End Sub
     Public Function fahrenheitToCelcius(ByVal FahrenheitVal As Double, Optional ByVal Rounding As Integer = 2) As Double
-        Dim intVal As Double
-        intVal = Math.Round((FahrenheitVal - 32) / 1.8, Rounding)
-        Return intVal
+        Return Math.Round((FahrenheitVal - 32) / 1.8, Rounding)
     End Function
 
     Public Sub SmoothDT(ByVal DT As DataTable, ByVal Sensitivity As Integer, Optional ByVal Delta As Boolean = False)
@@ -448,7 +441,6 @@ Public Class CFunctions
 
         Dim TempDT As DataTable
 
-        TempDT = New DataTable
         TempDT = SmoothDTAsDT(DTFrom, RoRSensitivity, True)
 
         Dim i, iMax As Integer
@@ -468,7 +460,6 @@ Public Class CFunctions
     Public Function SmoothDTAsDT(ByVal DT As DataTable, ByVal Sensitivity As Integer, Optional ByVal Delta As Boolean = False) As DataTable
         Dim OutDT As DataTable
 
-        OutDT = New DataTable
         OutDT = DT.Copy
         SmoothDT(OutDT, Sensitivity, Delta)
         Return OutDT
@@ -595,7 +586,6 @@ Public Class CFunctions
         Dim strB2pFlBzGas, strB2pFlBzFan, strB2pDrum As String
         Dim max, i As Integer
 
-        NewDS = New DataSet
         NewDS = OrigDS.Copy
         max = Graph.Series(1).Points.Count - 1
         For i = 0 To max
@@ -620,9 +610,9 @@ Public Class CFunctions
             Array.Copy(temp, 0, hash, 15, 16)
             AES.Key = hash
             AES.Mode = CipherMode.ECB
-            Dim DESEncrypter As ICryptoTransform = AES.CreateEncryptor
+            Dim Encryptor As ICryptoTransform = AES.CreateEncryptor
             Dim Buffer As Byte() = System.Text.Encoding.ASCII.GetBytes(input)
-            Return Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            Return Convert.ToBase64String(Encryptor.TransformFinalBlock(Buffer, 0, Buffer.Length))
         Catch ex As Exception
             Throw ex
         End Try
@@ -631,7 +621,7 @@ Public Class CFunctions
     Public Function AES_Decrypt(ByVal input As String, ByVal pass As String) As String
         Dim AES As New RijndaelManaged
         Dim Hash_AES As New MD5CryptoServiceProvider
-        Dim DESDecrypter As ICryptoTransform
+        Dim Decryptor As ICryptoTransform
         Dim Buffer As Byte()
         Dim hash() As Byte
         Try
@@ -641,9 +631,9 @@ Public Class CFunctions
             Array.Copy(temp, 0, hash, 15, 16)
             AES.Key = hash
             AES.Mode = CipherMode.ECB
-            DESDecrypter = AES.CreateDecryptor
+            Decryptor = AES.CreateDecryptor
             Buffer = Convert.FromBase64String(input)
-            Return System.Text.Encoding.ASCII.GetString(DESDecrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            Return System.Text.Encoding.ASCII.GetString(Decryptor.TransformFinalBlock(Buffer, 0, Buffer.Length))
         Catch ex As Exception
             Throw ex
         End Try
@@ -808,8 +798,7 @@ Public Class CFunctions
 
             Dim itm = New ListViewItem
             itm.Text = rslt
-            Dim itms = itm
-            With itms
+            With itm
                 .SubItems.Add(Deg(lstRules(rc).FromTemp, True, False, 0))
                 .SubItems.Add(Deg(lstRules(rc).ToTemp, True, False, 0))
                 .SubItems.Add(lstRules(rc).Gas & "%")
