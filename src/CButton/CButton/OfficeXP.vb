@@ -5,9 +5,9 @@ Namespace CButton
 Namespace Theme
 Public Class OfficeXP
     Private Rec As Rectangle
-    Private DrawText_Renamed As Boolean
-    Private Focused_Renamed As Boolean
-    Private Color_Renamed As Color
+    Private TextEffect As Boolean
+    Private IsFocused As Boolean
+    Private CurrentThemeColor As Color
 
     ''' <summary>
     ''' Rectangle is a structure, so this is a copy; a resized owner needs a new OfficeXP.
@@ -26,14 +26,14 @@ Public Class OfficeXP
     End Sub
 
     Private Sub DrawOver(ByVal e As PaintEventArgs)
-        Dim Brush As New SolidBrush(Color_Renamed)
+        Dim Brush As New SolidBrush(CurrentThemeColor)
         Dim p As Pen
         e.Graphics.FillRectangle(Brush, Rec.Left, Rec.Top, Rec.Width, Rec.Height)
         Brush.Dispose()
         Brush = New SolidBrush(Color.FromArgb(191, Color.White))
         ' The 1-pixel inset leaves a border of pure theme colour around the lightened fill.
         e.Graphics.FillRectangle(Brush, Rec.Left + 1, Rec.Top + 1, Rec.Width - 2, Rec.Height - 2)
-        If Focused_Renamed = True Then
+        If IsFocused = True Then
             p = New Pen(Color.FromArgb(128, Color.Black))
             p.DashStyle = Drawing2D.DashStyle.Dot
             e.Graphics.DrawRectangle(p, Rec.Left + 3, Rec.Top + 3, Rec.Width - 7, Rec.Height - 7)
@@ -45,12 +45,12 @@ Public Class OfficeXP
     Private Sub DrawPressed(ByVal e As PaintEventArgs)
         Dim Brush As SolidBrush
         Dim p As Pen
-        Brush = New SolidBrush(Color_Renamed)
+        Brush = New SolidBrush(CurrentThemeColor)
         e.Graphics.FillRectangle(Brush, Rec.Left, Rec.Top, Rec.Width, Rec.Height)
         Brush.Dispose()
-        Brush = New SolidBrush(ColorEffects.ColorMath.OverlayColors(ColorEffects.ColorMath.BlendColors(Color.White, Color_Renamed, 75), Color.Black, 50))
+        Brush = New SolidBrush(ColorEffects.ColorMath.OverlayColors(ColorEffects.ColorMath.BlendColors(Color.White, CurrentThemeColor, 75), Color.Black, 50))
         e.Graphics.FillRectangle(Brush, Rec.Left + 1, Rec.Top + 1, Rec.Width - 2, Rec.Height - 2)
-        If Focused_Renamed = True Then
+        If IsFocused = True Then
             p = New Pen(Color.FromArgb(128, Color.Black))
             p.DashStyle = Drawing2D.DashStyle.Dot
             e.Graphics.DrawRectangle(p, Rec.Left + 3, Rec.Top + 3, Rec.Width - 7, Rec.Height - 7)
@@ -64,9 +64,9 @@ Public Class OfficeXP
     ''' DrawText on each paint.
     ''' </summary>
     Public Sub DrawTheme(ByVal e As PaintEventArgs, ByVal state As States, ByVal textfx As Boolean, ByVal themecolor As Color, ByVal focused As Boolean)
-        DrawText_Renamed = textfx
-        Focused_Renamed = focused
-        Color_Renamed = themecolor
+        TextEffect = textfx
+        IsFocused = focused
+        CurrentThemeColor = themecolor
 
         ' Disabled and any other state paint no background, only text.
         Select Case state
@@ -81,7 +81,7 @@ Public Class OfficeXP
 
     Public Sub DrawText(ByVal e As PaintEventArgs, ByVal s As States, ByVal text As String, ByVal font As Font, ByVal forecolor As Color)
         Dim strFormat As StringFormat
-        Dim Forecolor_Renamed As Brush
+        Dim TextBrush As Brush
 
         strFormat = New StringFormat
         strFormat.LineAlignment = StringAlignment.Center
@@ -92,29 +92,29 @@ Public Class OfficeXP
         text = text & " "
 
         If s = States.MouseDown Then
-            If DrawText_Renamed Then
-                Forecolor_Renamed = New SolidBrush(Color.FromArgb(38, Color.Black))
+            If TextEffect Then
+                TextBrush = New SolidBrush(Color.FromArgb(38, Color.Black))
                 ' Text offsets count from the paint origin, not from Rec.Left or Rec.Top. Pressed
                 ' text moves one pixel to 2,2, and its shadow sits one pixel beyond at 3,3.
-                e.Graphics.DrawString(text, font, Forecolor_Renamed, New RectangleF(3, 3, Rec.Width - 2, Rec.Height - 2), strFormat)
-                Forecolor_Renamed.Dispose()
+                e.Graphics.DrawString(text, font, TextBrush, New RectangleF(3, 3, Rec.Width - 2, Rec.Height - 2), strFormat)
+                TextBrush.Dispose()
             End If
-            Forecolor_Renamed = New SolidBrush(forecolor)
-            e.Graphics.DrawString(text, font, Forecolor_Renamed, New RectangleF(2, 2, Rec.Width - 2, Rec.Height - 2), strFormat)
+            TextBrush = New SolidBrush(forecolor)
+            e.Graphics.DrawString(text, font, TextBrush, New RectangleF(2, 2, Rec.Width - 2, Rec.Height - 2), strFormat)
         ElseIf s = States.Disabled Then
             ' Disabled text ignores forecolor and the shadow flag.
-            Forecolor_Renamed = New SolidBrush(Color.FromKnownColor(KnownColor.GrayText))
-            e.Graphics.DrawString(text, font, Forecolor_Renamed, New RectangleF(1, 1, Rec.Width - 2, Rec.Height - 2), strFormat)
+            TextBrush = New SolidBrush(Color.FromKnownColor(KnownColor.GrayText))
+            e.Graphics.DrawString(text, font, TextBrush, New RectangleF(1, 1, Rec.Width - 2, Rec.Height - 2), strFormat)
         Else
-            If DrawText_Renamed Then
-                Forecolor_Renamed = New SolidBrush(Color.FromArgb(38, Color.Black))
-                e.Graphics.DrawString(text, font, Forecolor_Renamed, New RectangleF(2, 2, Rec.Width - 2, Rec.Height - 2), strFormat)
-                Forecolor_Renamed.Dispose()
+            If TextEffect Then
+                TextBrush = New SolidBrush(Color.FromArgb(38, Color.Black))
+                e.Graphics.DrawString(text, font, TextBrush, New RectangleF(2, 2, Rec.Width - 2, Rec.Height - 2), strFormat)
+                TextBrush.Dispose()
             End If
-            Forecolor_Renamed = New SolidBrush(forecolor)
-            e.Graphics.DrawString(text, font, Forecolor_Renamed, New RectangleF(1, 1, Rec.Width - 2, Rec.Height - 2), strFormat)
+            TextBrush = New SolidBrush(forecolor)
+            e.Graphics.DrawString(text, font, TextBrush, New RectangleF(1, 1, Rec.Width - 2, Rec.Height - 2), strFormat)
         End If
-        Forecolor_Renamed.Dispose()
+        TextBrush.Dispose()
         strFormat.Dispose()
     End Sub
 End Class
