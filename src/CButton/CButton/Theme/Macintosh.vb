@@ -6,7 +6,7 @@ Namespace CButton.Theme
 Public Class Macintosh
     Dim Border As Rectangle
     Dim tfx As Boolean
-    Dim lthmC As Color
+    Dim CurrentThemeColor As Color
 
     ''' <summary>
     ''' Border is set only here, so a resized owner needs a new instance.
@@ -21,32 +21,32 @@ Public Class Macintosh
     ''' four corner pixels unpainted. For a 10x10 rectangle at 0,0 they fill (0,1,10,8) and
     ''' (1,0,8,10), which leaves (0,0), (9,0), (0,9) and (9,9) empty.
     ''' </summary>
-    Private Sub drawborder1(b As Brush, e As Rectangle, g As PaintEventArgs)
+    Private Sub FillWithoutCorners(b As Brush, e As Rectangle, g As PaintEventArgs)
         g.Graphics.FillRectangle(b, e.Left, e.Top + 1, e.Width, e.Height - 2)
         g.Graphics.FillRectangle(b, e.Left + 1, e.Top, e.Width - 2, e.Height)
     End Sub
 
-    Private Sub drawmac1(g As PaintEventArgs)
-        Dim b As New SolidBrush(ColorMath.BlendColors(Color.Black, ColorMath.SoftLightColors(lthmC, Color.Black, 100), 50))
-        Me.drawborder1(b, New Rectangle(Border.Left, Border.Top, Border.Width, Border.Height), g)
+    Private Sub DrawOuterBorder(g As PaintEventArgs)
+        Dim b As New SolidBrush(ColorMath.BlendColors(Color.Black, ColorMath.SoftLightColors(CurrentThemeColor, Color.Black, 100), 50))
+        Me.FillWithoutCorners(b, New Rectangle(Border.Left, Border.Top, Border.Width, Border.Height), g)
         b.Dispose()
     End Sub
 
-    Private Sub drawmac(g As PaintEventArgs)
+    Private Sub DrawPressed(g As PaintEventArgs)
         Dim b As SolidBrush, c As Color, lc As Color
-        c = ColorMath.BlendColors(Color.Black, ColorMath.SoftLightColors(lthmC, Color.Black, 100), 30)
+        c = ColorMath.BlendColors(Color.Black, ColorMath.SoftLightColors(CurrentThemeColor, Color.Black, 100), 30)
         b = New SolidBrush(ColorMath.SoftLightColors(c, Color.Black, 75))
-        drawborder1(b, New Rectangle(Border.Left + 1, Border.Top + 1, Border.Width - 2, Border.Height - 2), g)
+        FillWithoutCorners(b, New Rectangle(Border.Left + 1, Border.Top + 1, Border.Width - 2, Border.Height - 2), g)
         b = New SolidBrush(c)
         ' Each later fill is smaller and paints over the previous one. The order decides which
         ' strips of each layer stay visible.
-        drawborder1(b, New Rectangle(Border.Left + 2, Border.Top + 2, _
+        FillWithoutCorners(b, New Rectangle(Border.Left + 2, Border.Top + 2, _
                                      Border.Width - 3, Border.Height - 3), g)
         b = New SolidBrush(ColorMath.BlendColors(Color.White, c, 15))
-        drawborder1(b, New Rectangle(Border.Left + 2, Border.Top + 2, _
+        FillWithoutCorners(b, New Rectangle(Border.Left + 2, Border.Top + 2, _
                                      Border.Width - 4, Border.Height - 4), g)
         b = New SolidBrush(c)
-        drawborder1(b, New Rectangle(Border.Left + 2, Border.Top + 2, _
+        FillWithoutCorners(b, New Rectangle(Border.Left + 2, Border.Top + 2, _
                                      Border.Width - 5, Border.Height - 5), g)
         lc = ColorMath.SoftLightColors(c, Color.Black, 25)
         ' The darker lines along the inner top and left edges make the button look pressed in.
@@ -55,23 +55,23 @@ Public Class Macintosh
         g.Graphics.DrawLine(New Pen(lc), Border.Left + 3, Border.Top + 2, Border.Left + Border.Width - 2, Border.Top + 2)
     End Sub
 
-    Private Sub drawmac2(g As PaintEventArgs)
+    Private Sub DrawRaised(g As PaintEventArgs)
         Dim b As SolidBrush, c As Color
-        b = New SolidBrush(ColorMath.BlendColors(Color.Black, ColorMath.SoftLightColors(lthmC, Color.Black, 100), 30))
-        drawborder1(b, New Rectangle(Border.Left + 1, Border.Top + 1, _
+        b = New SolidBrush(ColorMath.BlendColors(Color.Black, ColorMath.SoftLightColors(CurrentThemeColor, Color.Black, 100), 30))
+        FillWithoutCorners(b, New Rectangle(Border.Left + 1, Border.Top + 1, _
                                      Border.Width - 2, Border.Height - 2), g)
-        b = New SolidBrush(lthmC)
-        drawborder1(b, New Rectangle(Border.Left + 1, Border.Top + 1, _
+        b = New SolidBrush(CurrentThemeColor)
+        FillWithoutCorners(b, New Rectangle(Border.Left + 1, Border.Top + 1, _
                                      Border.Width - 3, Border.Height - 3), g)
         b = New SolidBrush(Color.White)
-        drawborder1(b, New Rectangle(Border.Left + 2, Border.Top + 2, _
+        FillWithoutCorners(b, New Rectangle(Border.Left + 2, Border.Top + 2, _
                                      Border.Width - 4, Border.Height - 4), g)
-        b = New SolidBrush(lthmC)
+        b = New SolidBrush(CurrentThemeColor)
         ' This last fill sits 1px inside the white layer, which leaves a white highlight on the
         ' top and left.
-        drawborder1(b, New Rectangle(Border.Left + 3, Border.Top + 3, _
+        FillWithoutCorners(b, New Rectangle(Border.Left + 3, Border.Top + 3, _
                                      Border.Width - 5, Border.Height - 5), g)
-        c = ColorMath.SoftLightColors(lthmC, Color.Black, 50)
+        c = ColorMath.SoftLightColors(CurrentThemeColor, Color.Black, 50)
         g.Graphics.DrawLine(New Pen(c), Border.Left + _
                             1, Border.Top + Border.Height - 3, Border.Left + Border.Width - 4, _
                             Border.Top + Border.Height - 3)
@@ -83,22 +83,22 @@ Public Class Macintosh
         ' DrawText reads tfx, so DrawTheme must run first on each paint. Otherwise the caption
         ' uses the setting from the previous call.
         tfx = textfx
-        lthmC = themecolor
+        CurrentThemeColor = themecolor
         ' The outer border is painted first, and each state's inner layers are drawn over it.
-        drawmac1(e)
+        DrawOuterBorder(e)
 
         If state = States.Normal Then
-            drawmac2(e)
+            DrawRaised(e)
         ElseIf state = States.MouseOver Then
-            drawmac2(e)
+            DrawRaised(e)
         ElseIf state = States.Focused Then
-            drawmac2(e)
+            DrawRaised(e)
         ElseIf state = States.MouseDown Then
             ' Only MouseDown gets the sunken look. Any state not listed here gets just the outer
             ' border.
-            drawmac(e)
+            DrawPressed(e)
         ElseIf state = States.Disabled Then
-            drawmac2(e)
+            DrawRaised(e)
         End If
     End Sub
 

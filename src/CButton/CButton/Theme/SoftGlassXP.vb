@@ -23,7 +23,7 @@ Public Class SoftGlassXP
     ''' 8x8, and the cross pieces are 100x22 and 92x30. A Rectg smaller than 2 * BrushWidth gives
     ''' the cross negative sizes.
     ''' </summary>
-    Private Sub GetTop(ByVal b As Brush, ByVal BrushWidth As Integer, ByVal Rectg As Rectangle, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub FillRoundedRect(ByVal b As Brush, ByVal BrushWidth As Integer, ByVal Rectg As Rectangle, ByVal e As System.Windows.Forms.PaintEventArgs)
         Dim RTL As New Point(Rectg.Left, Rectg.Top)
         Dim RTR As New Point(Rectg.Left + Rectg.Width, Rectg.Top)
         Dim RBL As New Point(Rectg.Left, Rectg.Top + Rectg.Height)
@@ -52,18 +52,18 @@ Public Class SoftGlassXP
             Case Else
                 DarkBrush = New SolidBrush(ColorMath.BlendColors(Color.Black, tcolor, 45))
         End Select
-        GetTop(DarkBrush, 4, (New Rectangle(0, 0, mainsize.Width, mainsize.Height)), e)
+        FillRoundedRect(DarkBrush, 4, (New Rectangle(0, 0, mainsize.Width, mainsize.Height)), e)
         DarkBrush.Dispose()
     End Sub
 
-    Private Sub DoOuter(ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub DoDisabled(ByVal e As System.Windows.Forms.PaintEventArgs)
         Dim LightBrush As Brush = New SolidBrush(ColorMath.FromRgbClamped(245, 244, 234))
         ' Like the other layers, this one is drawn from the origin 0,0, one pixel inside the base.
-        GetTop(LightBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
+        FillRoundedRect(LightBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
         LightBrush.Dispose()
     End Sub
 
-    Private Sub DoBorder(ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub DoMouseOver(ByVal e As System.Windows.Forms.PaintEventArgs)
         Dim Color1 As Color
         Dim Color2 As Color
         Dim Color3 As Color
@@ -76,11 +76,11 @@ Public Class SoftGlassXP
         ' Unlike DoNormal and DoFocus, this first mixes the tint with white, which makes the hover
         ' face lighter.
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 50), Color.Black, 60), Color.White, 100), Color.White, 60))
-        GetTop(TopBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
+        FillRoundedRect(TopBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
         TopBrush.Dispose()
 
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 50), Color.White, 60), Color.Black, 60))
-        GetTop(TopBrush, 3, (New Rectangle(2, 2, mainsize.Width - 3, mainsize.Height - 3)), e)
+        FillRoundedRect(TopBrush, 3, (New Rectangle(2, 2, mainsize.Width - 3, mainsize.Height - 3)), e)
         TopBrush.Dispose()
 
         Color1 = ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 50), Color.Black, 60), Color.White, 100)
@@ -99,7 +99,7 @@ Public Class SoftGlassXP
         LowerBrush = New LinearGradientBrush(New Point(0, 1), New Point(0, mainsize.Height - 1), Color1, Color3)
         LowerBrush.InterpolationColors = blend
         LowerBrush.GammaCorrection = True
-        GetTop(LowerBrush, 2, (New Rectangle(2, 2, mainsize.Width - 4, mainsize.Height - 4)), e)
+        FillRoundedRect(LowerBrush, 2, (New Rectangle(2, 2, mainsize.Width - 4, mainsize.Height - 4)), e)
         LowerBrush.Dispose()
     End Sub
 
@@ -114,11 +114,11 @@ Public Class SoftGlassXP
         blend = New ColorBlend
 
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.Black, 60), Color.White, 100), Color.White, 60))
-        GetTop(TopBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
+        FillRoundedRect(TopBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
         TopBrush.Dispose()
 
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 60), Color.Black, 60))
-        GetTop(TopBrush, 3, (New Rectangle(2, 2, mainsize.Width - 3, mainsize.Height - 3)), e)
+        FillRoundedRect(TopBrush, 3, (New Rectangle(2, 2, mainsize.Width - 3, mainsize.Height - 3)), e)
         TopBrush.Dispose()
 
         Color1 = ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.Black, 60), Color.White, 100)
@@ -133,7 +133,7 @@ Public Class SoftGlassXP
         LowerBrush = New LinearGradientBrush(New Point(0, 1), New Point(0, mainsize.Height - 1), Color1, Color3)
         LowerBrush.InterpolationColors = blend
         LowerBrush.GammaCorrection = True
-        GetTop(LowerBrush, 2, (New Rectangle(2, 2, mainsize.Width - 4, mainsize.Height - 4)), e)
+        FillRoundedRect(LowerBrush, 2, (New Rectangle(2, 2, mainsize.Width - 4, mainsize.Height - 4)), e)
         LowerBrush.Dispose()
     End Sub
 
@@ -146,11 +146,11 @@ Public Class SoftGlassXP
         Dim blend As New ColorBlend
 
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.Black, 60), Color.White, 100), Color.White, 60))
-        GetTop(TopBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
+        FillRoundedRect(TopBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
         TopBrush.Dispose()
 
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 60), Color.Black, 60))
-        GetTop(TopBrush, 3, (New Rectangle(2, 2, mainsize.Width - 3, mainsize.Height - 3)), e)
+        FillRoundedRect(TopBrush, 3, (New Rectangle(2, 2, mainsize.Width - 3, mainsize.Height - 3)), e)
         TopBrush.Dispose()
 
         Color1 = ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.Black, 60), Color.White, 100)
@@ -166,7 +166,7 @@ Public Class SoftGlassXP
         LowerBrush.InterpolationColors = blend
         LowerBrush.GammaCorrection = True
 
-        GetTop(LowerBrush, 2, (New Rectangle(2, 2, mainsize.Width - 4, mainsize.Height - 4)), e)
+        FillRoundedRect(LowerBrush, 2, (New Rectangle(2, 2, mainsize.Width - 4, mainsize.Height - 4)), e)
         LowerBrush.Dispose()
     End Sub
 
@@ -183,11 +183,11 @@ Public Class SoftGlassXP
         ' The pressed state reverses the shading. The gradient ends mixed with black instead of
         ' white, so the face darkens downwards.
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 40), Color.Black, 100), Color.Black, 50))
-        GetTop(TopBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
+        FillRoundedRect(TopBrush, 3, (New Rectangle(1, 1, mainsize.Width - 2, mainsize.Height - 2)), e)
         TopBrush.Dispose()
 
         TopBrush = New SolidBrush(ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.Black, 60), Color.White, 100))
-        GetTop(TopBrush, 3, (New Rectangle(2, 2, mainsize.Width - 3, mainsize.Height - 3)), e)
+        FillRoundedRect(TopBrush, 3, (New Rectangle(2, 2, mainsize.Width - 3, mainsize.Height - 3)), e)
         TopBrush.Dispose()
 
         Color1 = ColorMath.SoftLightColors(ColorMath.SoftLightColors(tcolor, Color.White, 40), Color.Black, 100)
@@ -202,7 +202,7 @@ Public Class SoftGlassXP
         LowerBrush = New LinearGradientBrush(New Point(0, 1), New Point(0, mainsize.Height - 1), Color1, Color3)
         LowerBrush.InterpolationColors = blend
         LowerBrush.GammaCorrection = True
-        GetTop(LowerBrush, 2, (New Rectangle(2, 2, mainsize.Width - 4, mainsize.Height - 4)), e)
+        FillRoundedRect(LowerBrush, 2, (New Rectangle(2, 2, mainsize.Width - 4, mainsize.Height - 4)), e)
         LowerBrush.Dispose()
     End Sub
 
@@ -221,13 +221,13 @@ Public Class SoftGlassXP
             Case States.Normal
                 DoNormal(e)
             Case States.MouseOver
-                DoBorder(e)
+                DoMouseOver(e)
             Case States.Focused
                 DoFocus(e)
             Case States.MouseDown
                 DoMouseDown(e)
             Case States.Disabled
-                DoOuter(e)
+                DoDisabled(e)
         End Select
     End Sub
 

@@ -42,7 +42,7 @@ Public Class WindowsXP
         ee.Graphics.FillRectangle(b, New Rectangle(p1.X + e, p1.Y, g.Width - (e * 2), g.Height))
     End Sub
 
-    Private Sub DrawBorderLayer1(ByVal ee As System.Windows.Forms.PaintEventArgs, ByVal ValueState As States)
+    Private Sub DrawOuterBorder(ByVal ee As System.Windows.Forms.PaintEventArgs, ByVal ValueState As States)
         Dim borderBrush As Brush
         If ValueState = States.Disabled Then
             borderBrush = New SolidBrush(ColorMath.FromRgbClamped(201, 199, 186))
@@ -54,13 +54,13 @@ Public Class WindowsXP
         DrawControlBox(borderBrush, 2, New Rectangle(rectBounds.Left, rectBounds.Top, rectBounds.Width, rectBounds.Height), ee)
         borderBrush.Dispose()
     End Sub
-    Private Sub DrawBorderLayer2(ByVal ee As System.Windows.Forms.PaintEventArgs)
+    Private Sub DrawDisabled(ByVal ee As System.Windows.Forms.PaintEventArgs)
         Dim fillBrush As Brush = New SolidBrush(ColorMath.FromRgbClamped(245, 244, 234))
         DrawControlBox(fillBrush, 1, New Rectangle(rectBounds.Left + 1, rectBounds.Top + 1, rectBounds.Width - 2, rectBounds.Height - 2), ee)
         fillBrush.Dispose()
     End Sub
 
-    Private Sub DrawBorder1(ByVal ee As System.Windows.Forms.PaintEventArgs)
+    Private Sub DrawFocused(ByVal ee As System.Windows.Forms.PaintEventArgs)
         Dim glossLineColor1, glossLineColor2, glossLineColor3 As Color
         Dim glossPath As Drawing2D.LinearGradientBrush
         Dim cb As Drawing2D.ColorBlend              'For the Gradient inside the control
@@ -106,7 +106,7 @@ Public Class WindowsXP
 
     End Sub
 
-    Private Sub DrawBorder2(ByVal ee As System.Windows.Forms.PaintEventArgs)
+    Private Sub DrawPressed(ByVal ee As System.Windows.Forms.PaintEventArgs)
 
         Dim glossLineColor1, glossLineColor2, glossLineColor3 As Color
         Dim glossPath As Drawing2D.LinearGradientBrush
@@ -141,7 +141,7 @@ Public Class WindowsXP
 
     End Sub
 
-    Private Sub DrawBorder3(ByVal ee As System.Windows.Forms.PaintEventArgs)
+    Private Sub DrawMouseOver(ByVal ee As System.Windows.Forms.PaintEventArgs)
 
         Dim glossLineColor1, glossLineColor2, glossLineColor3 As Color
         Dim glossPath As Drawing2D.LinearGradientBrush
@@ -184,7 +184,7 @@ Public Class WindowsXP
 
     End Sub
 
-    Private Sub DrawBorder4(ByVal ee As System.Windows.Forms.PaintEventArgs)
+    Private Sub DrawNormal(ByVal ee As System.Windows.Forms.PaintEventArgs)
         Dim glossLineColor1, glossLineColor2, glossLineColor3 As Color
         Dim glossPath As Drawing2D.LinearGradientBrush
         Dim cb As Drawing2D.ColorBlend              'For the Gradient inside the control
@@ -216,33 +216,33 @@ Public Class WindowsXP
     End Sub
 
     ''' <summary>
-    ''' Layer 1 must come first because each state's layers paint over its inside. A state not
+    ''' The outer border must come first because each state's layers paint over its inside. A state not
     ''' listed here gets only the outer border.
     ''' </summary>
     Public Sub DrawTheme(ByVal e As System.Windows.Forms.PaintEventArgs, ByVal state As States, ByVal TextFX As Boolean)
-        DrawBorderLayer1(e, state)
+        DrawOuterBorder(e, state)
         ' DrawText reads this field, so the glow follows the value from the last DrawTheme call.
         Me.TextFX = TextFX
         Select Case state
             Case States.Normal
 
-                DrawBorder4(e)
+                DrawNormal(e)
 
             Case States.MouseOver
 
-                DrawBorder3(e)
+                DrawMouseOver(e)
 
             Case States.Focused
 
-                DrawBorder1(e)
+                DrawFocused(e)
 
             Case States.MouseDown
 
-                DrawBorder2(e)
+                DrawPressed(e)
 
             Case States.Disabled
 
-                DrawBorderLayer2(e)
+                DrawDisabled(e)
         End Select
     End Sub
 
