@@ -11,11 +11,11 @@ Partial Public Class Aqua
     ByVal textfx As Boolean, _
     ByVal themecolor As Color)
         ' Must be set before DrawButton, which reads the theme colour for the body fill.
-        SetThemeColor = themecolor
+        CurrentThemeColor = themecolor
         ' The body is painted first; every state layer is then drawn inset by one pixel, so the
         ' body shows as a one-pixel outline ring.
         DrawButton(e, state)
-        HasText = textfx
+        TextEffect = textfx
         Select Case state
             Case States.Normal
                 DrawCover(e)
@@ -32,9 +32,9 @@ Partial Public Class Aqua
     End Sub
 
     Private _Bounds As Rectangle
-    Private HasText As Boolean
+    Private TextEffect As Boolean
 
-    Private SetThemeColor As Color
+    Private CurrentThemeColor As Color
 
     Sub DrawText( _
     ByVal e As System.Windows.Forms.PaintEventArgs, _
@@ -50,7 +50,7 @@ Partial Public Class Aqua
             .Alignment = StringAlignment.Center
             .Trimming = StringTrimming.EllipsisCharacter
         End With
-        Dim size As SizeF = e.Graphics.MeasureString(text, font, New SizeF(_Bounds.Width - 2, _Bounds.Height - 2), GraphicsText)
+        e.Graphics.MeasureString(text, font, New SizeF(_Bounds.Width - 2, _Bounds.Height - 2), GraphicsText)
         ' Concatenation turns a Nothing caption into an empty string before it reaches DrawString.
         text = text & ""
         Select Case s
@@ -59,7 +59,7 @@ Partial Public Class Aqua
             Case States.MouseDown
                 ' The translucent shadow is drawn one pixel beyond the caption and before it, so
                 ' the caption paints on top.
-                If HasText = True Then
+                If TextEffect = True Then
                     ForeColorBrush = New SolidBrush(Color.FromArgb(89, Color.Black))
                     e.Graphics.DrawString(text, font, ForeColorBrush, _
                    New RectangleF(3, 3, _Bounds.Width - 2, _Bounds.Height - 2), GraphicsText)
@@ -69,12 +69,12 @@ Partial Public Class Aqua
                 e.Graphics.DrawString(text, font, ForeColorBrush, _
                New RectangleF(2, 2, _Bounds.Width - 2, _Bounds.Height - 2), GraphicsText)
             Case States.Disabled
-                ' Disabled text never gets a shadow, whatever HasText says.
+                ' Disabled text never gets a shadow, whatever TextEffect says.
                 ForeColorBrush = New SolidBrush(Color.FromKnownColor(KnownColor.GrayText))
                 e.Graphics.DrawString(text, font, ForeColorBrush, _
                New RectangleF(1, 1, _Bounds.Width - 2, _Bounds.Height - 2), GraphicsText)
             Case Else
-                If HasText = True Then
+                If TextEffect = True Then
                     ForeColorBrush = New SolidBrush(Color.FromArgb(89, Color.Black))
                     e.Graphics.DrawString(text, font, ForeColorBrush, _
                    New RectangleF(2, 2, _Bounds.Width - 2, _Bounds.Height - 2), GraphicsText)
@@ -132,7 +132,7 @@ Partial Public Class Aqua
     ByVal state As States)
         Dim brush As Brush
         If state <> States.Disabled Then
-            brush = New SolidBrush(ColorMath.BlendColors(Color.Black, SetThemeColor, 70))
+            brush = New SolidBrush(ColorMath.BlendColors(Color.Black, CurrentThemeColor, 70))
         Else
             brush = New SolidBrush(ColorMath.FromRgbClamped(201, 199, 186))
         End If
@@ -155,14 +155,14 @@ Partial Public Class Aqua
         ' replaces the two colours passed to the constructor.
         Dim c As New ColorBlend, Grad2 As LinearGradientBrush
         With c
-            .Colors = New Color() {ColorMath.BlendColors(Color.Black, SetThemeColor, 25), SetThemeColor, ColorMath.BlendColors(Color.Black, SetThemeColor, 25)}
+            .Colors = New Color() {ColorMath.BlendColors(Color.Black, CurrentThemeColor, 25), CurrentThemeColor, ColorMath.BlendColors(Color.Black, CurrentThemeColor, 25)}
             .Positions = New Single() {0.0F, 0.5F, 1.0F}
         End With
         Grad2 = New LinearGradientBrush( _
         New Point(1, 0), _
         New Point(1, _Bounds.Height - 1), _
-        ColorMath.BlendColors(Color.Black, SetThemeColor, 25), _
-        ColorMath.BlendColors(Color.Black, SetThemeColor, 25))
+        ColorMath.BlendColors(Color.Black, CurrentThemeColor, 25), _
+        ColorMath.BlendColors(Color.Black, CurrentThemeColor, 25))
         Grad2.InterpolationColors = c
         DrawSmoothCorners(Grad2, New Rectangle(1, 1, _Bounds.Width - 2, _Bounds.Height - 2), b)
         Grad2.Dispose()

@@ -9,8 +9,8 @@ Partial Public Class Aqua
         Dim Grad As New Drawing2D.LinearGradientBrush( _
         New Point(1, 0), _
         New Point(1, _Bounds.Height - 1), _
-        ColorEffects.ColorMath.BlendColors(Color.White, SetThemeColor, 50), _
-        SetThemeColor)
+        ColorEffects.ColorMath.BlendColors(Color.White, CurrentThemeColor, 50), _
+        CurrentThemeColor)
         DrawSmoothCorners(Grad, New Rectangle(1, 1, _Bounds.Width - 2, _Bounds.Height - 2), b)
         Grad.Dispose()
     End Sub
@@ -22,8 +22,8 @@ Partial Public Class Aqua
         Dim Grad As New Drawing2D.LinearGradientBrush( _
         New Point(1, 0), _
         New Point(1, _Bounds.Height - 1), _
-        ColorEffects.ColorMath.BlendColors(Color.White, SetThemeColor, 75), _
-        ColorEffects.ColorMath.BlendColors(Color.White, SetThemeColor, 30))
+        ColorEffects.ColorMath.BlendColors(Color.White, CurrentThemeColor, 75), _
+        ColorEffects.ColorMath.BlendColors(Color.White, CurrentThemeColor, 30))
         DrawSmoothCorners(Grad, New Rectangle(1, 1, _Bounds.Width - 2, _Bounds.Height - 2), b)
         Grad.Dispose()
     End Sub

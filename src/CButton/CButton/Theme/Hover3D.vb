@@ -78,7 +78,7 @@ Public Class Hover3D
         textstring.LineAlignment = StringAlignment.Center
         textstring.Alignment = StringAlignment.Center
         textstring.Trimming = StringTrimming.EllipsisCharacter
-        Dim Sdd As SizeF = e.Graphics.MeasureString(text, font, New SizeF(WRc.Width - 2, WRc.Height - 2), textstring)
+        e.Graphics.MeasureString(text, font, New SizeF(WRc.Width - 2, WRc.Height - 2), textstring)
         text = text + vbNullString
         Select Case s
             Case States.MouseDown
