@@ -145,13 +145,13 @@ Module ColorMath
 
     Public Function InvertColor(ByVal oldColor As Color) As Color
 
-        Dim byteR As Integer = oldColor.R
-        Dim byteG As Integer = oldColor.G
-        Dim byteB As Integer = oldColor.B
+        Dim intR As Integer = oldColor.R
+        Dim intG As Integer = oldColor.G
+        Dim intB As Integer = oldColor.B
 
         ' Get complimentary color:
-        Return FromRgbClamped(255 - CInt(byteR), _
-            255 - CInt(byteG), 255 - CInt(byteB))
+        Return FromRgbClamped(255 - intR, _
+            255 - intG, 255 - intB)
 
     End Function
 
